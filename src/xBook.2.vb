@@ -6,6 +6,8 @@ Imports LORVAVEX.PROCNASA.GLOBAL
 
 Partial Public Class xBook
 
+    ' The host's configuration as the handlers see it, set by Funcion_Avanzada_.
+    Private Shared gConfig As LORVAVEX.PROCNASA.GLOBAL.CONFIG
 
     ''' <summary>
     ''' Book and sender are passed through untouched to the chosen function. A name matching no Case
@@ -15,7 +17,7 @@ Partial Public Class xBook
         Funcion_Avanzada_ = True 'Esto siempre devuelve TRUE, excepto si la función devuelve explícitamente FALSE. Esta bandera se utiliza para indicar si la Función_Avanzada llamó a alguna función válida del listado
 
         ' Reassigned on every call, before any branch runs.
-        gConfig = LORVAVEX.PROCNASA.GLOBAL.CONFIG
+        gConfig = New LORVAVEX.PROCNASA.GLOBAL.CONFIG
 
         'Seleccionador de Función
         Select Case Funcion

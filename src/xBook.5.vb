@@ -2,8 +2,8 @@ Imports System.ServiceModel
 Imports LORVAVEX.MINETRA.CoreFoundation
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
-Imports LORVAVEX.EVRERA.DataAccess
-Imports LORVAVEX.EVRERA.GLOBAL
+Imports LORVAVEX.PROCNASA.DataAccess
+Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
 
