@@ -257,8 +257,9 @@ Namespace LORVAVEX.MINETRA.Host
         End Sub
     End Class
 
-    ''' <summary>The extra-charge book: its header grid, the pass-through quantity box and its code.</summary>
+    ''' <summary>The extra-charge book: its header grid, the pass-through quantity box, its code and fields.</summary>
     Public Class GridHeaderBook
+        Inherits FieldsBook
         Public Property grdHeader As New GridHeader
         Public Property txt_ItemExcepcional_taxapassagem As New TextBox
         Public Property CodigoBook As String
@@ -282,9 +283,8 @@ Namespace LORVAVEX.MINETRA.Host
         Public ReadOnly Enabled As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
 
         Public Function GetText(ByVal name As String) As String
-            Dim texto As String = String.Empty
-            Texts.TryGetValue(name, texto)
-            Return texto
+            Dim texto As String = Nothing
+            Return If(Texts.TryGetValue(name, texto), texto, String.Empty)
         End Function
 
         Public Sub SetText(ByVal name As String, ByVal text As String)

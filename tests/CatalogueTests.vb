@@ -11,4 +11,23 @@ Public Class CatalogueTests
         Assert.Equal("12.44", item.Field.Value)
     End Sub
 
+    <Fact>
+    Public Sub ProjectAddsTheAssetRulesAndEveryRuleNameIsDispatched()
+        Dim catalogo As DataTable = XB.Get_Validacion_Avanzada_("-53297593")
+        Assert.Equal(54, catalogo.Rows.Count)
+        Assert.Equal({"1", "2"}, catalogo.Rows.Cast(Of DataRow).Take(2).Select(Function(r) r(0).ToString).ToArray)
+        Dim activos As New AssetList With {.SelectedItem = New Asset With {.Id_ = 9}}
+        Dim dialogos = Answering(Sub() Assert.False(XB.Validacion_Avanzada_(Nothing, activos, catalogo.Rows(1)(1).ToString)))
+        Assert.Equal("|ESTATUS DE ACTIVO INVALIDO", dialogos.Single.Substring(dialogos.Single.IndexOf("|"c)))
+    End Sub
+
+    <Fact>
+    Public Sub FunctionCatalogueListsTheReports()
+        Dim catalogo As DataTable = XB.Get_Funcion_Avanzada_(String.Empty)
+        Assert.Equal({"id", "title", "description", "SQL"}, catalogo.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray)
+        Assert.Equal(35, catalogo.Rows.Count)
+        Assert.Equal("Activo fijo de clase diferente", catalogo.Rows(0)("title"))
+        Assert.StartsWith("SELECT * FROM ST_Vw_Saldos_ WHERE ", catalogo.Rows(0)("SQL").ToString)
+    End Sub
+
 End Class

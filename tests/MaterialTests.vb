@@ -16,4 +16,25 @@ Public Class MaterialTests
         Assert.Equal(4.0, grid.CurrentRow.Cells("QntDisponivel").Value)
     End Sub
 
+    <Fact>
+    Public Sub DuplicateMaterialIsRejectedAndCleared()
+        Dim grid As DataGridView = NewGrid("IDMaterial,VlrTotal,VlrUnitario,QntDisponivel", 1, New Object() {"M1", 0, 1, 1}, New Object() {"M1", 0, Nothing, Nothing})
+        Dim resultado As Boolean = True
+        Dim dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(Nothing, grid, ValidateItemCode))
+        Assert.False(resultado)
+        Assert.Contains("'M1' já foi lançado", dialogos.Single)
+        Assert.Equal(String.Empty, grid.CurrentRow.Cells("IDMaterial").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ZeroPriceAsksForOne()
+        Dim grid As DataGridView = NewGrid("IDMaterial,VlrTotal,VlrUnitario,QntDisponivel", 0, New Object() {"M2", 0, Nothing, Nothing})
+        Dim resultado As Boolean
+        Dim dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(Nothing, grid, ValidateItemCode), "0", DialogResult.OK, "7.5")
+        Assert.True(resultado)
+        Assert.Equal(7.5, grid.CurrentRow.Cells("VlrUnitario").Value)
+        Assert.Equal(3, dialogos.Count)
+        Assert.Contains("R$ 0,00", dialogos(1))
+    End Sub
+
 End Class

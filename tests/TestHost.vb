@@ -39,7 +39,9 @@ Public Module TestHost
                                        vistos.Add(frm.Text & "|" & DialogText(frm))
                                        Dim respuesta As Object = answers(Math.Min(vistos.Count, answers.Length) - 1)
                                        If TypeOf respuesta Is String Then
-                                           frm.Controls.OfType(Of TextBox).First.Text = CStr(respuesta)
+                                           For Each caja As TextBox In frm.Controls.OfType(Of TextBox)
+                                               caja.Text = CStr(respuesta)
+                                           Next
                                            respuesta = DialogResult.OK
                                        End If
                                        frm.DialogResult = CType(respuesta, DialogResult)
