@@ -186,10 +186,10 @@ Namespace LORVAVEX.MINETRA.Host
     Public Class Document
         Public ReadOnly Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
+        ''' <summary>The column's value; an unset column reads as an empty cell (DBNull).</summary>
         Public Function GetColValue(ByVal column As String) As Object
             Dim valor As Object = Nothing
-            Values.TryGetValue(column, valor)
-            Return valor
+            Return If(Values.TryGetValue(column, valor), valor, DBNull.Value)
         End Function
 
         Public Sub SetColValue(ByVal column As String, ByVal value As Object)

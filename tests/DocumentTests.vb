@@ -63,6 +63,15 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub CustomerInvoicesNeedTheCustomer()
+        Dim dialogos = Answering(Sub() XB.Funcion_Avanzada_(libro, Nothing, "-53312270"))
+        Assert.Contains("Selecciona el cliente", dialogos.Single)
+        libro.CurrentDocument.SetColValue("Parte1", "8")
+        dialogos = Answering(Sub() XB.Funcion_Avanzada_(libro, Nothing, "-53312270"))
+        Assert.Contains("cuentas por cobrar del cliente: Incorrect syntax", dialogos.Single)
+    End Sub
+
+    <Fact>
     Public Sub EstimateDetailIsImportedWhenConfirmed()
         Exec("INSERT INTO PRD_EstimacionCC VALUES (1, 2); INSERT INTO PRD_EstimacionC VALUES (5, 77, 2);" &
              "INSERT INTO PRD_EstimacionD VALUES (5, 'A', 3, 'PN1'); INSERT INTO INVConcepto VALUES (3, 100)")
