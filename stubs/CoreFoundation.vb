@@ -9,7 +9,6 @@ Imports Mono.Data.Sqlite
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
     Public Class CLS_BookInfo
-        Public Property BookCode As String
         Public Property HeaderTableName As String
         Public Property DetailTableName As String
     End Class
@@ -22,9 +21,9 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 
         ''' <summary>The book registered under the code (a text, a number or an enumEJBOOK member).</summary>
         Public Function GetBook(ByVal code As Object) As EntityObjects.CLS_BookInfo
-            Dim dt As DataTable = Consulta.Ejecutar("SELECT BookCode, HeaderTableName, DetailTableName FROM Books WHERE BookCode = @code", CONFIG.SystemConnectionString, code.ToString)
+            Dim dt As DataTable = Consulta.Ejecutar("SELECT HeaderTableName, DetailTableName FROM Books WHERE BookCode = @p", CONFIG.SystemConnectionString, code.ToString)
             If dt.Rows.Count = 0 Then Throw New ArgumentException(String.Format("Book '{0}' not found.", code))
-            Return New EntityObjects.CLS_BookInfo With {.BookCode = CStr(dt.Rows(0)("BookCode")), .HeaderTableName = dt.Rows(0)("HeaderTableName").ToString, .DetailTableName = dt.Rows(0)("DetailTableName").ToString}
+            Return New EntityObjects.CLS_BookInfo With {.HeaderTableName = dt.Rows(0)("HeaderTableName").ToString, .DetailTableName = dt.Rows(0)("DetailTableName").ToString}
         End Function
 
         ''' <summary>The book of a book type, which is its code.</summary>
@@ -46,9 +45,9 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 
         ''' <summary>Loads document n: its header row(s) and its detail rows.</summary>
         Public Sub SetNumDocto(ByVal n As Integer)
-            dtEnc = Consulta.Ejecutar(String.Format("SELECT * FROM [{0}] WHERE NumDoc = @n", book.HeaderTableName), CONFIG.SystemConnectionString, n)
+            dtEnc = Consulta.Ejecutar(String.Format("SELECT * FROM [{0}] WHERE NumDoc = @p", book.HeaderTableName), CONFIG.SystemConnectionString, n)
             If Not String.IsNullOrEmpty(book.DetailTableName) Then
-                dtDet = Consulta.Ejecutar(String.Format("SELECT * FROM [{0}] WHERE NumDoc = @n", book.DetailTableName), CONFIG.SystemConnectionString, n)
+                dtDet = Consulta.Ejecutar(String.Format("SELECT * FROM [{0}] WHERE NumDoc = @p", book.DetailTableName), CONFIG.SystemConnectionString, n)
             End If
         End Sub
 
@@ -70,12 +69,12 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 
     End Class
 
-    ''' <summary>Parameterised queries of the stand-in's own look-ups.</summary>
+    ''' <summary>The stand-in's own look-ups, with their one value bound as @p.</summary>
     Friend Class Consulta
         Friend Shared Function Ejecutar(ByVal sql As String, ByVal connectionString As String, ByVal valor As Object) As DataTable
             Using cn As New SqliteConnection(connectionString), cmd As New SqliteCommand(sql, cn)
                 cn.Open()
-                cmd.Parameters.AddWithValue(If(sql.Contains("@code"), "@code", If(sql.Contains("@id"), "@id", "@n")), valor)
+                cmd.Parameters.AddWithValue("@p", valor)
                 Dim tabla As New DataTable
                 Using reader As SqliteDataReader = cmd.ExecuteReader()
                     tabla.Load(reader)
@@ -101,7 +100,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
     Public Class CLS_AccountingSystemBAL
         ''' <summary>The accounting system of the book; an empty one (Id 0) when none is set.</summary>
         Public Function GetEntityObjects(ByVal bookId As Integer) As EntityObjects.InternalBooks.CLS_AccountingSystemInfo
-            Dim dt As DataTable = Consulta.Ejecutar("SELECT Id, BookRelacionCuentaDepto FROM AccountingSystem WHERE Id = @id", CONFIG.SystemConnectionString, bookId)
+            Dim dt As DataTable = Consulta.Ejecutar("SELECT Id, BookRelacionCuentaDepto FROM AccountingSystem WHERE Id = @p", CONFIG.SystemConnectionString, bookId)
             Dim info As New EntityObjects.InternalBooks.CLS_AccountingSystemInfo
             If dt.Rows.Count > 0 Then
                 info.Id = CInt(dt.Rows(0)("Id"))
@@ -113,7 +112,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
 
 End Namespace
 
-Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 
     Public Class Functions
         Public Shared Function GetHeaderTableName(ByVal bookCode As String) As String
@@ -124,14 +123,14 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
     Public Class CLS_MAESTRA
         Public Property ConnectionString As String
         Public Function GetHeaderTableName(ByVal bookCode As String) As String
-            Dim dt As DataTable = BusinessLayer.Consulta.Ejecutar("SELECT HeaderTableName FROM Books WHERE BookCode = @code", ConnectionString, bookCode)
+            Dim dt As DataTable = BusinessLayer.Consulta.Ejecutar("SELECT HeaderTableName FROM Books WHERE BookCode = @p", ConnectionString, bookCode)
             Return If(dt.Rows.Count > 0, dt.Rows(0)(0).ToString, String.Empty)
         End Function
     End Class
 
 End Namespace
 
-Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataAccessLayer
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataAccessLayer
 
     ''' <summary>SQL texts of the extra-charge book, written for the stand-in schema.</summary>
     Public Class CLS_AccessDB
@@ -166,7 +165,6 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects
 
     Public Class CLS_ProjectInfo
         Public Property Id As Integer
-        Public Property Name As String
         Public Property EbookDatabase As String
     End Class
 
