@@ -8,11 +8,7 @@ Partial Public Class xBook
     ''' </summary>
     Private Shared Function RentaSalon(ByVal Book As Object, ByVal sender As Object) As Boolean
         Try
-            Dim controles As Dictionary(Of String, Object) = ControlesEtiquetados(Book)
-            ' Without the days, the rate or the rent control nothing is written.
-            If controles.ContainsKey("Resultado") AndAlso controles.ContainsKey("Tarifa") AndAlso controles.ContainsKey("Renta") Then
-                controles("Renta").Field.Value = Convert.ToDecimal(controles("Resultado").Field.Value) * Convert.ToDecimal(controles("Tarifa").Field.Value)
-            End If
+            CalcularRenta(CamposEtiquetados(Book), "Resultado", "Tarifa", "Renta")
             Return True
         Catch ex As Exception
             MessageBox.Show("Ocurrio un error en RentaSalon, " + ex.Message)
@@ -26,37 +22,12 @@ Partial Public Class xBook
     ''' </summary>
     Private Shared Function Totales(ByVal Book As Object, ByVal sender As Object) As Boolean
         Try
-            Dim controles As Dictionary(Of String, Object) = ControlesEtiquetados(Book)
-            If controles.ContainsKey("Total") Then
-                Dim total As Decimal = 0
-                For Each importe As String In {"Renta", "Extra"}
-                    If controles.ContainsKey(importe) Then total += Convert.ToDecimal(controles(importe).Field.Value)
-                Next
-                controles("Total").Field.Value = total
-            End If
+            CalcularTotal(CamposEtiquetados(Book), {"Renta", "Extra"}, "Total")
             Return True
         Catch ex As Exception
             MessageBox.Show("Ocurrio un error en Totales, " + ex.Message)
             Return False
         End Try
-    End Function
-
-    ''' <summary>
-    ''' Los controles ControlTag de todas las colecciones del libro, por su nombre
-    ''' (PositiveNames). Si un nombre se repite, gana el ultimo, como en DuracionEvento.
-    ''' </summary>
-    Private Shared Function ControlesEtiquetados(ByVal Book As Object) As Dictionary(Of String, Object)
-        Dim controles As New Dictionary(Of String, Object)
-        If Book IsNot Nothing Then
-            For Each coleccion As Object In Book.Collections.Values
-                For Each control As Object In coleccion.Controls
-                    If control.GetType.BaseType.Name.ToString.Trim = "ControlTag" Then
-                        controles(control.Tag.Config.Properties.PositiveNames) = control
-                    End If
-                Next
-            Next
-        End If
-        Return controles
     End Function
 
     ''' <summary>
@@ -67,26 +38,18 @@ Partial Public Class xBook
     Private Shared Function TecmEventoDuracPrecio(ByVal Book As Object, ByVal sender As Object) As Boolean
         If Not TecmDuracionEvento(Book, sender) Then Return False
         Try
-            Dim controles As New Dictionary(Of String, Object)
+            Dim campos As New Dictionary(Of String, Object)
             If Book IsNot Nothing Then
                 For Each HJ As Object In Book.Workbook.Sheets
                     For Each oCtrl As Object In HJ.Controls
                         If oCtrl.GetType.BaseType.Name.ToString.Trim = "LorvavexNumericBox" Then
-                            controles(oCtrl.dataBinding.metadata.dataSource.name) = oCtrl
+                            campos(oCtrl.dataBinding.metadata.dataSource.name) = oCtrl.Binding
                         End If
                     Next
                 Next
             End If
-            If controles.ContainsKey("DiasEvento") AndAlso controles.ContainsKey("TarifaEvento") AndAlso controles.ContainsKey("RentaEvento") Then
-                controles("RentaEvento").Binding.Value = Convert.ToDecimal(controles("DiasEvento").Binding.Value) * Convert.ToDecimal(controles("TarifaEvento").Binding.Value)
-            End If
-            If controles.ContainsKey("TotalEvento") Then
-                Dim total As Decimal = 0
-                For Each importe As String In {"RentaEvento", "ExtraEvento"}
-                    If controles.ContainsKey(importe) Then total += Convert.ToDecimal(controles(importe).Binding.Value)
-                Next
-                controles("TotalEvento").Binding.Value = total
-            End If
+            CalcularRenta(campos, "DiasEvento", "TarifaEvento", "RentaEvento")
+            CalcularTotal(campos, {"RentaEvento", "ExtraEvento"}, "TotalEvento")
             Return True
         Catch ex As Exception
             MessageBox.Show("Datos de Evento Mibevan: " + ex.Message)
@@ -110,6 +73,42 @@ Partial Public Class xBook
     Private Shared Function VillBanqTotales(ByVal Book As Object, ByVal sender As Object) As Boolean
         Return Totales(Book, sender)
     End Function
+
+    ''' <summary>
+    ''' Los campos (Field) de los controles ControlTag de todas las colecciones del libro, por su
+    ''' nombre (PositiveNames). Si un nombre se repite, gana el ultimo, como en DuracionEvento.
+    ''' </summary>
+    Private Shared Function CamposEtiquetados(ByVal Book As Object) As Dictionary(Of String, Object)
+        Dim campos As New Dictionary(Of String, Object)
+        If Book IsNot Nothing Then
+            For Each coleccion As Object In Book.Collections.Values
+                For Each control As Object In coleccion.Controls
+                    If control.GetType.BaseType.Name.ToString.Trim = "ControlTag" Then
+                        campos(control.Tag.Config.Properties.PositiveNames) = control.Field
+                    End If
+                Next
+            Next
+        End If
+        Return campos
+    End Function
+
+    ''' <summary>Renta = dias por tarifa. Sin alguno de los tres campos no se escribe nada.</summary>
+    Private Shared Sub CalcularRenta(ByVal campos As Dictionary(Of String, Object), ByVal dias As String, ByVal tarifa As String, ByVal renta As String)
+        If campos.ContainsKey(dias) AndAlso campos.ContainsKey(tarifa) AndAlso campos.ContainsKey(renta) Then
+            campos(renta).Value = Convert.ToDecimal(campos(dias).Value) * Convert.ToDecimal(campos(tarifa).Value)
+        End If
+    End Sub
+
+    ''' <summary>Total = suma de los importes presentes; sin campo de total no se escribe nada.</summary>
+    Private Shared Sub CalcularTotal(ByVal campos As Dictionary(Of String, Object), ByVal importes As String(), ByVal total As String)
+        If campos.ContainsKey(total) Then
+            Dim suma As Decimal = 0
+            For Each importe As String In importes
+                If campos.ContainsKey(importe) Then suma += Convert.ToDecimal(campos(importe).Value)
+            Next
+            campos(total).Value = suma
+        End If
+    End Sub
 
 #End Region
 

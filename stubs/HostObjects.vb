@@ -184,16 +184,15 @@ Namespace LORVAVEX.MINETRA.Host
     End Class
 
     Public Class Document
-        Public ReadOnly Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Inherits Record
 
         ''' <summary>The column's value; an unset column reads as an empty cell (DBNull).</summary>
         Public Function GetColValue(ByVal column As String) As Object
-            Dim valor As Object = Nothing
-            Return If(Values.TryGetValue(column, valor), valor, DBNull.Value)
+            Return If(Values.ContainsKey(column), Values(column), DBNull.Value)
         End Function
 
         Public Sub SetColValue(ByVal column As String, ByVal value As Object)
-            Values(column) = value
+            SetValue(column, value)
         End Sub
     End Class
 
@@ -266,7 +265,7 @@ Namespace LORVAVEX.MINETRA.Host
     End Class
 
     Public Class GridHeader
-        Public ReadOnly Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Inherits Record
 
         Public Function GetValue(ByVal column As String) As Object
             Return Values(column)
