@@ -112,11 +112,10 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             Dim sentencias As New List(Of Sentencia)
             For Each trozo As String In trozos
                 If trozo.Trim = String.Empty Then Continue For
-                Dim m As RegularExpressions.Match = RegularExpressions.Regex.Match(trozo, "^\s*exec(?:ute)?\s+([\w\.\[\]]+)\s*(.*)$", RegularExpressions.RegexOptions.IgnoreCase Or RegularExpressions.RegexOptions.Singleline)
+                Dim m As RegularExpressions.Match = RegularExpressions.Regex.Match(trozo, "^\s*exec(?:ute)?\s+(\w+)\s*(.*)$", RegularExpressions.RegexOptions.IgnoreCase Or RegularExpressions.RegexOptions.Singleline)
                 Dim s As New Sentencia With {.Texto = trozo}
                 If m.Success Then
-                    s.Procedimiento = m.Groups(1).Value.Replace("[", "").Replace("]", "")
-                    If s.Procedimiento.StartsWith("dbo.", StringComparison.OrdinalIgnoreCase) Then s.Procedimiento = s.Procedimiento.Substring(4)
+                    s.Procedimiento = m.Groups(1).Value
                     Dim argumentos As String = m.Groups(2).Value.Trim
                     If argumentos <> String.Empty Then
                         Dim n As Integer = 0
