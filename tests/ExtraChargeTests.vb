@@ -14,29 +14,23 @@ Public Class ExtraChargeTests
         Next
     End Sub
 
-    Private Function Run(ByVal regla As String, ByVal grid As DataGridView, ByRef dialogos As List(Of String)) As Boolean
-        Dim resultado As Boolean
-        dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(livro, grid, regla))
-        Return resultado
-    End Function
-
     <Fact>
     Public Sub LoadRowDataFillsTheServiceItemAndRejectsADuplicate()
         Const Colunas As String = "ItemExtra,Valor,QtdDocumentos,Variacao,ModoChamada"
         Dim dialogos As List(Of String) = Nothing
         Dim grid As DataGridView = NewGrid(Colunas, 0, New Object() {"X1", 10, Nothing, Nothing, Nothing})
-        Assert.True(Run("-53298938", grid, dialogos))
+        Assert.True(Validate(livro, grid, "-53298938", dialogos))
         Assert.Equal("3", grid.CurrentRow.Cells("QtdDocumentos").Value)
         Assert.Equal(1.5, grid.CurrentRow.Cells("Variacao").Value)
         Assert.Equal(2.0, grid.CurrentRow.Cells("ModoChamada").Value)
         Assert.Contains("Falta digitar el nit", dialogos.Single)
 
         grid = NewGrid(Colunas, 1, New Object() {"X1", 10, Nothing, Nothing, Nothing}, New Object() {"X1", 10, Nothing, Nothing, Nothing})
-        Assert.False(Run("-53298938", grid, dialogos))
+        Assert.False(Validate(livro, grid, "-53298938", dialogos))
         Assert.Contains("Já foi informado item extraordinário 'X1'", dialogos.Single)
 
         livro.grdHeader.Values("CodigoItem") = "NADA"
-        Assert.False(Run("-53298938", grid, dialogos))
+        Assert.False(Validate(livro, grid, "-53298938", dialogos))
         Assert.Contains("Item 'NADA' não encontrado!", dialogos.Single)
     End Sub
 
@@ -44,7 +38,7 @@ Public Class ExtraChargeTests
     Public Sub LoadRowDataOnlyInformsWithoutAHeaderItem()
         Dim dialogos As List(Of String) = Nothing
         livro.grdHeader.Values("CodigoItem") = "0"
-        Assert.True(Run("-53298938", NewGrid("ItemExtra", 0, New Object() {"X1"}), dialogos))
+        Assert.True(Validate(livro, NewGrid("ItemExtra", 0, New Object() {"X1"}), "-53298938", dialogos))
         Assert.Contains("Favor informar o item no cabeçalho!", dialogos.Single)
     End Sub
 
@@ -53,10 +47,10 @@ Public Class ExtraChargeTests
         Const Colunas As String = "ValorEncargo,VariacaoMinima,VariacaoMaxima,Qtde,Valor"
         Dim dialogos As List(Of String) = Nothing
         livro.grdHeader.Values("CodigoLivro") = "0"
-        Assert.False(Run("-53299060", NewGrid(Colunas, 0, New Object() {-5, 0, 0, 1, 0}), dialogos))
+        Assert.False(Validate(livro, NewGrid(Colunas, 0, New Object() {-5, 0, 0, 1, 0}), "-53299060", dialogos))
         Assert.Contains("não pode ser negativo", dialogos.Single)
         Dim grid As DataGridView = NewGrid(Colunas, 0, New Object() {12, 0, 0, 1, 0})
-        Assert.True(Run("-53299060", grid, dialogos))
+        Assert.True(Validate(livro, grid, "-53299060", dialogos))
         Assert.Equal(12.0, grid.CurrentRow.Cells("Valor").Value)
     End Sub
 
@@ -65,16 +59,16 @@ Public Class ExtraChargeTests
         Const Colunas As String = "QtdeOriginal,Qtde,VariacaoInformada,Valor,VariacaoMinima,VariacaoMaxima,VariacaoIntervalo"
         Dim dialogos As List(Of String) = Nothing
         livro.grdHeader.Values("SubCodigo") = "SUB1"
-        Assert.False(Run("-53299101", NewGrid(Colunas, 0, New Object() {10, 12, -1, 10, 5, 20, Nothing}), dialogos))
+        Assert.False(Validate(livro, NewGrid(Colunas, 0, New Object() {10, 12, -1, 10, 5, 20, Nothing}), "-53299101", dialogos))
         Assert.Contains("A variação não pode ser negativa!", dialogos.Single)
 
         Dim grid As DataGridView = NewGrid(Colunas, 0, New Object() {10, 12, 1, 10, 5, 20, Nothing})
-        Assert.True(Run("-53299101", grid, dialogos))
+        Assert.True(Validate(livro, grid, "-53299101", dialogos))
         Assert.EndsWith("Informe uma variação 3 ou maior.", dialogos.Single)
         Assert.Equal(1.0, grid.CurrentRow.Cells("VariacaoIntervalo").Value)
 
         grid = NewGrid(Colunas, 0, New Object() {10, 12, 30, 10, 5, 20, Nothing})
-        Assert.True(Run("-53299101", grid, dialogos))
+        Assert.True(Validate(livro, grid, "-53299101", dialogos))
         Assert.EndsWith("Informe uma variação 18 ou menor.", dialogos.Single)
     End Sub
 

@@ -8,27 +8,21 @@ Public Class PurchaseDocumentTests
         libro.Fields.SetText("cIngred_C", "900")
     End Sub
 
-    Private Function Run(ByVal regla As String, ByVal grid As DataGridView, ByRef dialogos As List(Of String)) As Boolean
-        Dim resultado As Boolean
-        dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(libro, grid, regla))
-        Return resultado
-    End Function
-
     <Fact>
     Public Sub UnitPriceMustNotExceedTheOriginal()
         Const Colunas As String = "precio_unitario,monto,precio_unitario_ori,precio_unitario_neto,por_desc_fin"
         Dim dialogos As List(Of String) = Nothing
         Dim grid As DataGridView = NewGrid(Colunas, 0, New Object() {80, 100, 90, Nothing, Nothing})
-        Assert.True(Run("-53299129", grid, dialogos))
+        Assert.True(Validate(libro, grid, "-53299129", dialogos))
         Assert.Equal(80.0, grid.CurrentRow.Cells("precio_unitario_neto").Value)
         Assert.Equal(20.0, grid.CurrentRow.Cells("por_desc_fin").Value)
 
         grid = NewGrid(Colunas, 0, New Object() {95, 100, 90, Nothing, Nothing})
-        Assert.False(Run("-53299129", grid, dialogos))
+        Assert.False(Validate(libro, grid, "-53299129", dialogos))
         Assert.Contains("no puede ser mayor al precio original", dialogos.Single)
         Assert.Equal(100.0, grid.CurrentRow.Cells("precio_unitario").Value)
 
-        Assert.False(Run("-53299129", NewGrid(Colunas, 0, New Object() {-1, 100, 90, Nothing, Nothing}), dialogos))
+        Assert.False(Validate(libro, NewGrid(Colunas, 0, New Object() {-1, 100, 90, Nothing, Nothing}), "-53299129", dialogos))
         Assert.Contains("no puede ser menor a 0", dialogos.Single)
     End Sub
 
@@ -36,10 +30,10 @@ Public Class PurchaseDocumentTests
     Public Sub AmountMustBePositive()
         Dim dialogos As List(Of String) = Nothing
         Dim grid As DataGridView = NewGrid("monto", 0, New Object() {0})
-        Assert.False(Run("-53298764", grid, dialogos))
+        Assert.False(Validate(libro, grid, "-53298764", dialogos))
         Assert.Contains("debe ser mayor a 0", dialogos.Single)
         Assert.Equal(0, grid.CurrentRow.Cells("monto").Value)
-        Assert.True(Run("-53298764", NewGrid("monto", 0, New Object() {5}), dialogos))
+        Assert.True(Validate(libro, NewGrid("monto", 0, New Object() {5}), "-53298764", dialogos))
     End Sub
 
     <Fact>
@@ -50,7 +44,7 @@ Public Class PurchaseDocumentTests
         Dim grid As DataGridView = NewGrid("monto,cantidad,costo,por_descuento_comer,por_desc_fin_adi,por_desc_fin_total,desc_fin_1,desc_fin_2", 0,
                                            New Object() {250, 4, 0, 0, 0, Nothing, Nothing, Nothing})
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Run("-53298896", grid, dialogos), String.Join(";", dialogos))
+        Assert.True(Validate(libro, grid, "-53298896", dialogos), String.Join(";", dialogos))
         Assert.Empty(dialogos)
         Assert.Equal("1000", libro.Fields.GetText("N_LIB_DESC_CONT"))
         Assert.Equal("50", libro.Fields.GetText("N_TOT_LIB_DESC"))
@@ -60,7 +54,7 @@ Public Class PurchaseDocumentTests
         Assert.True(libro.Fields.Enabled("N_DESC_FINAN"))
 
         libro.Fields.SetText("cIngred_C", "")
-        Assert.True(Run("-53298896", grid, dialogos))
+        Assert.True(Validate(libro, grid, "-53298896", dialogos))
         Assert.Contains("Falta digitar el nit del proveedor", dialogos.Single)
     End Sub
 

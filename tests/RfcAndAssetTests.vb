@@ -1,11 +1,5 @@
 Public Class RfcAndAssetTests
 
-    Private Function Rule(ByVal regla As String, ByVal sender As Object, ByRef dialogos As List(Of String)) As Boolean
-        Dim resultado As Boolean
-        dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(Nothing, sender, regla))
-        Return resultado
-    End Function
-
     Private Function Supplier(ByVal rfc As String) As ParameterForm
         Dim frm As New ParameterForm
         frm.txtRfcProveedor.Text = rfc
@@ -15,51 +9,51 @@ Public Class RfcAndAssetTests
     <Fact>
     Public Sub PersonaFisicaRfcNeedsAPersonRfcWithARealDate()
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Rule("-53299825", New TextBox With {.Text = "GODE561231GR8"}, dialogos))
+        Assert.True(Validate(Nothing, New TextBox With {.Text = "GODE561231GR8"}, "-53299825", dialogos))
         Assert.Empty(dialogos)
-        Assert.False(Rule("-53299825", New TextBox With {.Text = "GODE5612"}, dialogos))
+        Assert.False(Validate(Nothing, New TextBox With {.Text = "GODE5612"}, "-53299825", dialogos))
         Assert.Contains("13 dígitos", dialogos.Single)
-        Assert.False(Rule("-53299825", New TextBox With {.Text = "GODE561331GR8"}, dialogos))
+        Assert.False(Validate(Nothing, New TextBox With {.Text = "GODE561331GR8"}, "-53299825", dialogos))
         Assert.Single(dialogos)
     End Sub
 
     <Fact>
     Public Sub SupplierRfcRules()
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Rule("-53299855", Supplier("ABC010115AB1"), dialogos))
-        Assert.True(Rule("-53299855", Supplier(""), dialogos))
-        Assert.False(Rule("-53299855", Supplier("ABC01011"), dialogos))
+        Assert.True(Validate(Nothing, Supplier("ABC010115AB1"), "-53299855", dialogos))
+        Assert.True(Validate(Nothing, Supplier(""), "-53299855", dialogos))
+        Assert.False(Validate(Nothing, Supplier("ABC01011"), "-53299855", dialogos))
         Assert.Contains("El RFC no es válido", dialogos.Single)
-        Assert.True(Rule("-53299801", Supplier("GODE-561231-GR8"), dialogos))
+        Assert.True(Validate(Nothing, Supplier("GODE-561231-GR8"), "-53299801", dialogos))
         Assert.Empty(dialogos)
-        Assert.False(Rule("-53299801", Supplier("GODE561231GR8"), dialogos))
+        Assert.False(Validate(Nothing, Supplier("GODE561231GR8"), "-53299801", dialogos))
         Assert.Contains("El RFC no es válido", dialogos.Single)
     End Sub
 
     <Fact>
     Public Sub RegexFieldRejectsAMalformedRfc()
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Rule("-53299867", New TextBox With {.Text = "ABC0101150A1"}, dialogos))
-        Assert.True(Rule("-53299867", New TextBox, dialogos))
-        Assert.False(Rule("-53299867", New TextBox With {.Text = "ABC"}, dialogos))
+        Assert.True(Validate(Nothing, New TextBox With {.Text = "ABC0101150A1"}, "-53299867", dialogos))
+        Assert.True(Validate(Nothing, New TextBox, "-53299867", dialogos))
+        Assert.False(Validate(Nothing, New TextBox With {.Text = "ABC"}, "-53299867", dialogos))
         Assert.Contains("Formato de RFC no valido", dialogos.Single)
     End Sub
 
     <Fact>
     Public Sub AssetStatusBelowFivePasses()
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Rule("-53299893", New AssetList With {.SelectedItem = New Asset With {.Id_ = 4}}, dialogos))
+        Assert.True(Validate(Nothing, New AssetList With {.SelectedItem = New Asset With {.Id_ = 4}}, "-53299893", dialogos))
         Assert.Empty(dialogos)
-        Assert.False(Rule("-53299893", New AssetList With {.SelectedItem = New Asset With {.Id_ = 5}}, dialogos))
+        Assert.False(Validate(Nothing, New AssetList With {.SelectedItem = New Asset With {.Id_ = 5}}, "-53299893", dialogos))
         Assert.Contains("ESTATUS DE ACTIVO INVALIDO", dialogos.Single)
-        Assert.False(Rule("-53299893", New AssetList, dialogos))
+        Assert.False(Validate(Nothing, New AssetList, "-53299893", dialogos))
         Assert.StartsWith("xBook|Valida_Estatus_Activo", dialogos.Single)
     End Sub
 
     <Fact>
     Public Sub InfoRuleInformsAndPasses()
         Dim dialogos As List(Of String) = Nothing
-        Assert.True(Rule("-53299919", Nothing, dialogos))
+        Assert.True(Validate(Nothing, Nothing, "-53299919", dialogos))
         Assert.Contains("misma vida útil", dialogos.Single)
     End Sub
 

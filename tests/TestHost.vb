@@ -61,6 +61,13 @@ Public Module TestHost
         Return Answering(action, New Object() {DialogResult.OK})
     End Function
 
+    ''' <summary>Runs a validation rule through the dispatcher, answering its dialogs with OK.</summary>
+    Public Function Validate(ByVal book As Object, ByVal sender As Object, ByVal rule As String, ByRef dialogs As List(Of String)) As Boolean
+        Dim resultado As Boolean
+        dialogs = Answering(Sub() resultado = LORVAVEX.MINETRA.xBook.xBook.Validacion_Avanzada_(book, sender, rule))
+        Return resultado
+    End Function
+
     ''' <summary>A grid (on a form, not shown) with the columns and rows given; the current row is the one at "current".</summary>
     Public Function NewGrid(ByVal columns As String, ByVal current As Integer, ParamArray rows As Object()()) As DataGridView
         Dim grid As New DataGridView With {.AllowUserToAddRows = False}
