@@ -6,8 +6,8 @@ Imports LORVAVEX.PROCNASA.GLOBAL
 
 Partial Public Class xBook
 
-    ' The host's configuration as the handlers see it, set by Funcion_Avanzada_.
-    Private Shared gConfig As LORVAVEX.PROCNASA.GLOBAL.CONFIG
+    ' The host's configuration as the handlers see it, held from the start (Funcion_Avanzada_ renews it).
+    Private Shared gConfig As New LORVAVEX.PROCNASA.GLOBAL.CONFIG
 
     ''' <summary>
     ''' Book and sender are passed through untouched to the chosen function. A name matching no Case

@@ -8,8 +8,6 @@ Public Class ParameterRecordTests
              "VALUES (1, 1, 'BSO_VALUEENDTIME', 'txtVariable', 'dtpInicio', 'dtpFin', 'BSO_IDTBVARIABLEUI', 'BSO_VALUESTARTDATE', 'BSO_VALUEENDDATE', 1);" &
              "INSERT INTO [Book.tBookVariableParameter] (idBookVariableParameter, IdConfig, BSO_TYPEPARAMETER, BSO_VALUEENDTIME, BSO_IDTBVARIABLEUI, BSO_VALUESTARTDATE, BSO_VALUEENDDATE, Active) " &
              "VALUES (2, 1, 'INICIO', '2026-01-01', 'V1', '2026-03-05', '2026-03-20', 1)")
-        ' gConfig is set by the function dispatcher, which the host calls before its forms validate.
-        XB.Funcion_Avanzada_(Nothing, Nothing, String.Empty)
     End Sub
 
     Private Function Form(ByVal inicio As Date, ByVal fin As Date, ByVal combo As String) As ParameterForm

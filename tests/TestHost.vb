@@ -1,6 +1,19 @@
 Imports System.Reflection
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("xBook.Tests.ParameterRecordsFirst", "xBook.Tests")>
+
+''' <summary>
+''' Runs the parameter-record tests first, so that their rules meet xBook as a host's first call
+''' does, before any function has run.
+''' </summary>
+Public Class ParameterRecordsFirst
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(ByVal collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) Not c.DisplayName.EndsWith(".ParameterRecordTests"))
+    End Function
+End Class
 
 ''' <summary>
 ''' What a test needs of the host: a fresh stand-in database made from the schema file, set as
