@@ -126,7 +126,7 @@ Partial Public Class xBook
             Dim Nit As String = owner.Fields.GetText("cIngred_C").ToString.Trim
             Dim Descuento_Comercial As String = owner.Fields.GetText("cIngred_D").ToString.Trim
             'Validar Nit
-            If Nit = String.Empty Or Nit = " - " Then
+            If Nit = String.Empty Or Nit = "-" Then
                 MessageBox.Show("Falta digitar el nit del proveedor", String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return True
             End If

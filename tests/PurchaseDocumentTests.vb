@@ -53,9 +53,13 @@ Public Class PurchaseDocumentTests
         Assert.Equal("949", libro.Fields.GetText("N_NETO"))
         Assert.True(libro.Fields.Enabled("N_DESC_FINAN"))
 
-        libro.Fields.SetText("cIngred_C", "")
-        Assert.True(Validate(libro, grid, "-53298896", dialogos))
-        Assert.Contains("Falta digitar el nit del proveedor", dialogos.Single)
+        For Each nit In {"", " - "}
+            libro.Fields.SetText("cIngred_C", nit)
+            libro.Fields.SetText("N_NETO", "")
+            Assert.True(Validate(libro, grid, "-53298896", dialogos))
+            Assert.Contains("Falta digitar el nit del proveedor", dialogos.Single)
+            Assert.Equal("", libro.Fields.GetText("N_NETO"))
+        Next
     End Sub
 
 End Class
