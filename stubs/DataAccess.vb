@@ -1,8 +1,8 @@
 ' Stand-in for the host's data access (LORVAVEX.PROCNASA.DataAccess) on SQLite. The given SQL
 ' runs as it is written; the stand-in adds only what SQLite lacks: the xbook schema prefix (the
-' same database attached as "xbook") and stored procedure calls (exec/execute NAME args), whose
-' bodies are rows of the table sys_procedures with the call's literal arguments bound as
-' @p1..@pn (and a named argument under its own name too).
+' same database attached as "xbook") and stored procedure calls (exec/execute NAME args, or NAME
+' args alone at the start of a batch), whose bodies are rows of the table sys_procedures with the
+' call's literal arguments bound as @p1..@pn (and a named argument under its own name too).
 Imports System.Text
 Imports Mono.Data.Sqlite
 
@@ -36,15 +36,16 @@ Namespace LORVAVEX.PROCNASA.DataAccess
                     attach.Parameters.AddWithValue("@file", New SqliteConnectionStringBuilder(connectionString).DataSource)
                     attach.ExecuteNonQuery()
                 End Using
-                For Each sentencia As Sentencia In Split(sql)
+                Dim sentencias As List(Of Sentencia) = Split(sql)
+                ' As on SQL Server, a batch may begin with a procedure's name alone, without exec.
+                If sentencias.Count > 0 AndAlso sentencias(0).Procedimiento Is Nothing AndAlso
+                   Cuerpo(cn, RegularExpressions.Regex.Match(sql, "^\s*(\w+)").Groups(1).Value) IsNot Nothing Then sentencias = Split("exec " & sql)
+                For Each sentencia As Sentencia In sentencias
                     Using cmd As New SqliteCommand(sentencia.Texto, cn)
                         If sentencia.Procedimiento IsNot Nothing Then
-                            Using buscar As New SqliteCommand("SELECT body FROM sys_procedures WHERE name = @name COLLATE NOCASE", cn)
-                                buscar.Parameters.AddWithValue("@name", sentencia.Procedimiento)
-                                Dim cuerpo As Object = buscar.ExecuteScalar()
-                                If cuerpo Is Nothing OrElse IsDBNull(cuerpo) Then Throw New DataException(String.Format("Could not find stored procedure '{0}'.", sentencia.Procedimiento))
-                                cmd.CommandText = CStr(cuerpo)
-                            End Using
+                            Dim texto As String = Cuerpo(cn, sentencia.Procedimiento)
+                            If texto Is Nothing Then Throw New DataException(String.Format("Could not find stored procedure '{0}'.", sentencia.Procedimiento))
+                            cmd.CommandText = texto
                             For Each p As KeyValuePair(Of String, Object) In sentencia.Parametros
                                 cmd.Parameters.AddWithValue(p.Key, p.Value)
                             Next
@@ -59,6 +60,17 @@ Namespace LORVAVEX.PROCNASA.DataAccess
                 Next
             End Using
             Return cambiadas
+        End Function
+
+        ''' <summary>The body of the procedure in sys_procedures, or Nothing when it (or the table, as the schema is made) isn't there.</summary>
+        Private Shared Function Cuerpo(ByVal cn As SqliteConnection, ByVal nombre As String) As String
+            Using buscar As New SqliteCommand("SELECT name FROM sqlite_master WHERE name = 'sys_procedures'", cn)
+                If buscar.ExecuteScalar() Is Nothing Then Return Nothing
+                buscar.CommandText = "SELECT body FROM sys_procedures WHERE name = @name COLLATE NOCASE"
+                buscar.Parameters.AddWithValue("@name", nombre)
+                Dim valor As Object = buscar.ExecuteScalar()
+                Return If(valor Is Nothing OrElse IsDBNull(valor), Nothing, CStr(valor))
+            End Using
         End Function
 
         Private Class Sentencia

@@ -256,6 +256,11 @@ Namespace LORVAVEX.MINETRA.Host
         End Sub
     End Class
 
+    ''' <summary>The service-entry sheet book, with its item grid.</summary>
+    Public Class ServiceEntryBook
+        Public Property dgItemDocto As New DataGridView
+    End Class
+
     ''' <summary>The extra-charge book: its header grid, the pass-through quantity box, its code and fields.</summary>
     Public Class GridHeaderBook
         Inherits FieldsBook

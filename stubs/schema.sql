@@ -2,6 +2,7 @@
 -- the host's books (Books: a book's header and detail tables; a document is the rows whose
 -- NumDoc is its number) and the stored procedures (sys_procedures: SQLite bodies with the
 -- call's arguments as @p1..@pn). No rows of data: tests and the example insert their own.
+-- Amounts are DOUBLE: Mono's provider reads a column declared REAL in single precision.
 
 CREATE TABLE sys_procedures (name TEXT PRIMARY KEY, body TEXT NOT NULL);
 CREATE TABLE Books (BookCode TEXT PRIMARY KEY, HeaderTableName TEXT, DetailTableName TEXT);
@@ -16,7 +17,7 @@ CREATE TABLE [Book.tBookVariableParameter] (idBookVariableParameter INTEGER PRIM
 -- Materials and prices (xBook.11)
 CREATE TABLE SBOCONFIG (IDCONFIG INTEGER PRIMARY KEY, IDPreco INTEGER);
 CREATE TABLE CADMAT_PRECOS (IDPreco INTEGER, IDMaterial TEXT, IDGrupo TEXT, IDSubGrupo TEXT, Descricao TEXT, UND TEXT,
-    DescUnid TEXT, aliquota_ISSQN REAL, Quant REAL, Unitario REAL);
+    DescUnid TEXT, aliquota_ISSQN DOUBLE, Quant DOUBLE, Unitario DOUBLE);
 
 -- Product keys (xBook.17)
 CREATE TABLE CPCopa (vwProductKey TEXT, ConceptClaveSAT TEXT);
@@ -30,19 +31,23 @@ CREATE TABLE DocConsec (Procedimiento TEXT, Tipo TEXT, Consecutivo TEXT);
 CREATE TABLE PRD_EstimacionCC (NumDoc INTEGER, TipoSub INTEGER);
 CREATE TABLE PRD_EstimacionC (NumDoc INTEGER, NumEst INTEGER, tiposub INTEGER);
 CREATE TABLE PRD_EstimacionD (NumDoc INTEGER, A1 TEXT, A3 INTEGER, ProyectNum TEXT);
-CREATE TABLE INVConcepto (ConceptoID INTEGER PRIMARY KEY, PrecioBase REAL);
+CREATE TABLE INVConcepto (ConceptoID INTEGER PRIMARY KEY, PrecioBase DOUBLE);
 
 -- Titles (xBook.20)
-CREATE TABLE ct_logic (ct_logic TEXT, ct_short_name TEXT, ct_base TEXT, total_amount REAL, base_amount REAL, short_amount REAL);
-CREATE TABLE job_hours (ct_logic TEXT, id_imputate TEXT, entry_exit_number TEXT, total_amount REAL);
+CREATE TABLE ct_logic (ct_logic TEXT, ct_short_name TEXT, ct_base TEXT, total_amount DOUBLE, base_amount DOUBLE, short_amount DOUBLE);
+CREATE TABLE job_hours (ct_logic TEXT, id_imputate TEXT, entry_exit_number TEXT, total_amount DOUBLE);
 
 -- Extra-charge book (xBook.6)
 CREATE TABLE ENCARGOS_ENC (NumDoc INTEGER, Valor TEXT, RegistroServico TEXT, TaxaPassagem TEXT);
 CREATE TABLE ITENS_ENC (NumDoc INTEGER, CodigoItem TEXT);
-CREATE TABLE DOCUMENTOS_ENC (NumDoc INTEGER, ItemExtra TEXT, CodigoAux TEXT, Valor2 REAL);
+CREATE TABLE DOCUMENTOS_ENC (NumDoc INTEGER, ItemExtra TEXT, CodigoAux TEXT, Valor2 DOUBLE);
 CREATE TABLE DocumentTypeGrid (CodigoBook TEXT, CodigoProc TEXT, CodigoItemExc TEXT);
-CREATE TABLE ItemExtraValor (CodigoItemExc TEXT, Quantidade INTEGER, Documento TEXT, Codigo TEXT, Valor2 REAL);
-CREATE TABLE ItemExtraGrupo (SBId TEXT, ItemExtra TEXT, QtdDocumentos INTEGER, Variacao REAL, ModoChamada REAL);
+CREATE TABLE ItemExtraValor (CodigoItemExc TEXT, Quantidade INTEGER, Documento TEXT, Codigo TEXT, Valor2 DOUBLE);
+CREATE TABLE ItemExtraGrupo (SBId TEXT, ItemExtra TEXT, QtdDocumentos INTEGER, Variacao DOUBLE, ModoChamada DOUBLE);
+
+-- Service-entry sheets (xBook11): the eBook configuration and the eJBOOK book's header
+CREATE TABLE eBookCfg (eBookCfgCodUsrLogin TEXT);
+CREATE TABLE eJBOOK_ENC (NumDoc INTEGER, Cod_Usr_Act TEXT, Cod_Usr_Proc TEXT);
 
 -- Purchase control book (xBookOLD)
 CREATE TABLE BoCtrl_ENC (NumDoc INTEGER, nproveedor_id TEXT, ningred_1 TEXT, ningred_2 TEXT, ningred_3 TEXT, ningred_4 TEXT, ningred_5 TEXT);
@@ -54,6 +59,7 @@ INSERT INTO Books VALUES ('ENCARGOS', 'ENCARGOS_ENC', NULL);
 INSERT INTO Books VALUES ('ITENS', 'ITENS_ENC', NULL);
 INSERT INTO Books VALUES ('DOCUMENTOS', 'DOCUMENTOS_ENC', NULL);
 INSERT INTO Books VALUES ('BoCtrl', 'BoCtrl_ENC', NULL);
+INSERT INTO Books VALUES ('eJBOOK', 'eJBOOK_ENC', NULL);
 
 INSERT INTO sys_procedures VALUES ('spcCliD', 'SELECT Pais, COALESCE(Estado, @p3) AS Estado FROM CLIE WHERE IdClie = @p4');
 INSERT INTO sys_procedures VALUES ('spPRDSI', 'SELECT ProyectID, Descripcion AS DescripcionCto, ClaveProyecto FROM ProyectOrden WHERE Tipo = ''PORD'' AND IdOrden = @p1');
@@ -64,3 +70,4 @@ INSERT INTO sys_procedures VALUES ('spEstimaConsec', 'SELECT Consecutivo AS NumD
 INSERT INTO sys_procedures VALUES ('spEstimaInfo', 'SELECT COUNT(*) AS Estimaciones FROM PRD_EstimacionC');
 INSERT INTO sys_procedures VALUES ('SPDocConsecDet', 'UPDATE DocConsec SET Consecutivo = @p2 WHERE Procedimiento = @p1');
 INSERT INTO sys_procedures VALUES ('spEstimaSAI', 'SELECT Procedimiento, Tipo, Consecutivo FROM DocConsec');
+INSERT INTO sys_procedures VALUES ('sp_eBookCfg', 'SELECT eBookCfgCodUsrLogin FROM eBookCfg');

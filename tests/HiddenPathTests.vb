@@ -49,6 +49,19 @@ Public Class HiddenPathTests
     End Sub
 
     <Fact>
+    Public Sub ServiceEntrySheetPassesUntilTheEBookIsConfigured()
+        NewDatabase()
+        Dim libro As New ServiceEntryBook
+        Dim dialogos As List(Of String) = Nothing
+        Assert.True(Validate(libro, Nothing, "-53298796", dialogos))
+        Assert.Empty(dialogos)
+        Exec("INSERT INTO eBookCfg VALUES ('ana')")
+        Assert.False(Validate(libro, Nothing, "-53298796", dialogos))
+        Assert.Contains("Ha ocurrido el siguiente error:", dialogos.Single)
+        Assert.Contains("-53283274", dialogos.Single)
+    End Sub
+
+    <Fact>
     Public Sub PublicHiddenHandlersCalledDirectly()
         NewDatabase()
         Dim grid As DataGridView = NewGrid("Cantidad,UC", 0, New Object() {1, 1})

@@ -5,7 +5,7 @@ Public Class TitleRecordTests
     Public Sub New()
         NewDatabase()
         Exec("INSERT INTO xbook.ct_logic VALUES ('L1', 'corto', 'ct_short_name', 100, 80, 60);" &
-             "INSERT INTO xbook.job_hours VALUES ('ABC', '012', '345', 75.5)")
+             "INSERT INTO xbook.job_hours VALUES ('ABC', '012', '345', 75.45)")
     End Sub
 
     <Fact>
@@ -30,7 +30,7 @@ Public Class TitleRecordTests
     Public Sub ImputationAmountFromTheCostCenter()
         forma.CurrentRecord.SetValue("cost_center", "ABC-012-000000345")
         XB.Funcion_Avanzada_(forma, Nothing, "-53310799")
-        Assert.Equal(75.5, forma.CurrentRecord("imputation_amount"))
+        Assert.Equal(75.45, forma.CurrentRecord("imputation_amount"))
     End Sub
 
     <Fact>
