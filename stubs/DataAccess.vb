@@ -36,11 +36,9 @@ Namespace LORVAVEX.PROCNASA.DataAccess
                     attach.Parameters.AddWithValue("@file", New SqliteConnectionStringBuilder(connectionString).DataSource)
                     attach.ExecuteNonQuery()
                 End Using
-                Dim sentencias As List(Of Sentencia) = Split(sql)
                 ' As on SQL Server, a batch may begin with a procedure's name alone, without exec.
-                If sentencias.Count > 0 AndAlso sentencias(0).Procedimiento Is Nothing AndAlso
-                   Cuerpo(cn, RegularExpressions.Regex.Match(sql, "^\s*(\w+)").Groups(1).Value) IsNot Nothing Then sentencias = Split("exec " & sql)
-                For Each sentencia As Sentencia In sentencias
+                If Cuerpo(cn, RegularExpressions.Regex.Match(sql, "^\s*(\w+)").Groups(1).Value) IsNot Nothing Then sql = "exec " & sql
+                For Each sentencia As Sentencia In Split(sql)
                     Using cmd As New SqliteCommand(sentencia.Texto, cn)
                         If sentencia.Procedimiento IsNot Nothing Then
                             Dim texto As String = Cuerpo(cn, sentencia.Procedimiento)
