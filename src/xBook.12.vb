@@ -220,7 +220,7 @@ Partial Public Class xBook
 
                 dtEsc = SqlHelper.ExecuteDatatable(lsCad, CONFIG.SystemConnectionString)
 
-                lsCad = String.Format(StringLookup.dc(-53282669) & dtEsc.Rows(0)("iNumEsc").ToString().Trim & StringLookup.dc(-53282626), strNumArt)
+                lsCad = String.Format(StringLookup.dc(-53282669) & dtEsc.Rows(0)("iNumEsc").ToString().Trim & StringLookup.dc(-53282626), Replace(strNumArt, "'", "''"))
 
                 dtResult = SqlHelper.ExecuteDatatable(lsCad, CONFIG.SystemConnectionString)
 
@@ -343,7 +343,7 @@ Partial Public Class xBook
 
                             dtEsc = SqlHelper.ExecuteDatatable(sCon, CONFIG.SystemConnectionString)
 
-                            sCon = String.Format(String.Concat(StringLookup.dc(-53282669), dtEsc.Rows(0)("iNumEsc").ToString().Trim, StringLookup.dc(-53282626)), strNumArt)
+                            sCon = String.Format(String.Concat(StringLookup.dc(-53282669), dtEsc.Rows(0)("iNumEsc").ToString().Trim, StringLookup.dc(-53282626)), Replace(strNumArt, "'", "''"))
 
                             dtResult = SqlHelper.ExecuteDatatable(sCon, CONFIG.SystemConnectionString)
 
@@ -430,7 +430,7 @@ Partial Public Class xBook
 
                         dtEsc = SqlHelper.ExecuteDatatable(sCon, CONFIG.SystemConnectionString)
 
-                        sCon = String.Format(String.Concat(StringLookup.dc(-53282669), dtEsc.Rows(0)("iNumEsc").ToString().Trim, StringLookup.dc(-53282626)), strNumArt)
+                        sCon = String.Format(String.Concat(StringLookup.dc(-53282669), dtEsc.Rows(0)("iNumEsc").ToString().Trim, StringLookup.dc(-53282626)), Replace(strNumArt, "'", "''"))
 
                         dtResult = SqlHelper.ExecuteDatatable(sCon, CONFIG.SystemConnectionString)
 

@@ -79,11 +79,11 @@ Partial Public Class xBook
 
             Dim lastNumber As Integer = CType(IIf(bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281179)).ToString().Trim() = String.Empty, 0, bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281179)).ToString), Integer)
             If nextNumber = bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281162)) Or nextNumber = lastNumber Then
-                documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336285), formatId, series), CType(CONFIG.SystemConnectionString, String)))
+                documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336285), formatId.Replace("'", "''"), series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
                 If documentCount = 0 Then
                     result = True
                 Else
-                    documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336160), formatId, series), CType(CONFIG.SystemConnectionString, String)))
+                    documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336160), formatId.Replace("'", "''"), series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
                     Dim formNumber As Integer
                     If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                         formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
@@ -127,12 +127,12 @@ Partial Public Class xBook
                     ebookDatabase = books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim
                 End If
             End If
-            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336397), ebookDatabase, formatId), CType(CONFIG.SystemConnectionString, String)))
+            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336397), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
 
             If documentNumber = 0 Then
                 result = True
             Else
-                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336812), ebookDatabase, formatId), CType(CONFIG.SystemConnectionString, String)))
+                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336812), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
                 If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                     formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
                 End If
@@ -171,7 +171,7 @@ Partial Public Class xBook
                     ebookDatabase = books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim
                 End If
             End If
-            If CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336620), ebookDatabase, formatId), CType(CONFIG.SystemConnectionString, String))) = 0 Then
+            If CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336620), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String))) = 0 Then
                 result = True
             Else
                 CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53285002), True)
@@ -234,11 +234,11 @@ Partial Public Class xBook
                 End If
             End If
             series = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53335256)).ToString().Trim()
-            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335225), ebookDatabase, series), CType(CONFIG.SystemConnectionString, String)))
+            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335225), ebookDatabase, series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
             If documentNumber = 0 Then
                 result = True
             Else
-                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335156), ebookDatabase, series), CType(CONFIG.SystemConnectionString, String)))
+                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335156), ebookDatabase, series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
                 If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                     formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
                 End If
@@ -276,7 +276,7 @@ Partial Public Class xBook
                 Dim strAlmacen As String = CStr(grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
                 _IDAlmacen = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53335454)).ToString().Trim()
 
-                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen, strProducto, strAlmacen), CType(CONFIG.SystemConnectionString, String))
+                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''"), Replace(strAlmacen, "'", "''")), CType(CONFIG.SystemConnectionString, String))
 
                 If (stockTable IsNot Nothing) AndAlso (stockTable.Rows.Count > 0) Then
                     Dim _DataRow As DataRow = stockTable.Rows(0)
@@ -287,7 +287,7 @@ Partial Public Class xBook
                 End If
 
                 'Busco en todos los almacenes
-                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335656), _IDAlmacen, strProducto), CType(CONFIG.SystemConnectionString, String))
+                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335656), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String))
 
                 If (stockTable IsNot Nothing) AndAlso (stockTable.Rows.Count > 0) Then
 

@@ -16,7 +16,7 @@ Partial Public Class xBook
 
                 dtDoc = Nothing
 
-                dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
+                dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio.Replace("'", "''") & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
 
                 If dtDoc IsNot Nothing Then
 
@@ -117,7 +117,7 @@ Partial Public Class xBook
             If Not String.IsNullOrEmpty(folio) And Not String.IsNullOrEmpty(cliente) Then
 
                 dtDoc = Nothing
-                dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
+                dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio.Replace("'", "''") & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
                 If dtDoc IsNot Nothing Then
                     If dtDoc.Rows.Count > 0 Then
                         tipoDocPagos = String.Empty
@@ -127,7 +127,7 @@ Partial Public Class xBook
                         If tipoDocActual = StringLookup.dc(-53285265) Then
                             Dim dtCliente As DataTable = Nothing
                             If tipoDocPagos = StringLookup.dc(-53323881) Then
-                                dtCliente = ExecuteDatatable(StringLookup.dc(-53218974) & folio & StringLookup.dc(-53218916) & cliente & StringLookup.dc(-53218907), SystemConnectionString)
+                                dtCliente = ExecuteDatatable(StringLookup.dc(-53218974) & folio.Replace("'", "''") & StringLookup.dc(-53218916) & cliente.Replace("'", "''") & StringLookup.dc(-53218907), SystemConnectionString)
                                 If dtCliente IsNot Nothing Then
                                     If dtCliente.Rows.Count > 0 Then
                                         tipoCliente = dtCliente.Rows(0).Item(StringLookup.dc(-53218857)).ToString().Trim()
@@ -135,7 +135,7 @@ Partial Public Class xBook
                                 End If
                             End If
                             If tipoDocPagos = StringLookup.dc(-53323873) Then
-                                dtCliente = ExecuteDatatable(StringLookup.dc(-53218853) & folio & StringLookup.dc(-53219318) & cliente & StringLookup.dc(-53218907), SystemConnectionString)
+                                dtCliente = ExecuteDatatable(StringLookup.dc(-53218853) & folio.Replace("'", "''") & StringLookup.dc(-53219318) & cliente.Replace("'", "''") & StringLookup.dc(-53218907), SystemConnectionString)
                                 If dtCliente IsNot Nothing Then
                                     If dtCliente.Rows.Count > 0 Then
                                         tipoCliente = dtCliente.Rows(0).Item(StringLookup.dc(-53218857)).ToString().Trim()

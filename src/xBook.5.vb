@@ -28,7 +28,7 @@ Partial Public Class xBook
                 Dim Required As String = String.Empty
 
                 ds_Required = SqlHelper.ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) _
-                                                                             & requiredIndentifierKey & StringLookup.dc(-53325535) _
+                                                                             & requiredIndentifierKey.Replace("'", "''") & StringLookup.dc(-53325535) _
                                                                              & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
                 If Not ds_Required Is Nothing Then
                     If ds_Required.Rows.Count > 0 Then
@@ -46,7 +46,7 @@ Partial Public Class xBook
                     End If
                 End If
                 Dim ds_detalle As DataTable = Nothing
-                ds_detalle = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324151) & StringLookup.dc(-53323954) & requiredIndentifierKey & StringLookup.dc(-53325535) _
+                ds_detalle = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324151) & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") & StringLookup.dc(-53325535) _
                 & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
                 If Not ds_detalle Is Nothing AndAlso ds_detalle.Rows.Count > 0 Then
                     Dim cantidadDetailRecords As Integer = 0
@@ -125,7 +125,7 @@ Partial Public Class xBook
 
                 Dim ds_Required As DataTable = Nothing
 
-                ds_Required = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.HeaderTableName & StringLookup.dc(-53323954) & requiredIndentifierKey _
+                ds_Required = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.HeaderTableName & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") _
                                                                                  & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
 
 
@@ -199,7 +199,7 @@ Partial Public Class xBook
                 sqlQuery = String.Empty
                 dt_Cuenta = Nothing
                 sqlQuery = StringLookup.dc(-53324785)
-                sqlQuery = sqlQuery & StringLookup.dc(-53324756) & Status & StringLookup.dc(-53324722) & Department & StringLookup.dc(-53324702) & Collector & StringLookup.dc(-53324046)
+                sqlQuery = sqlQuery & StringLookup.dc(-53324756) & Status.Replace("'", "''") & StringLookup.dc(-53324722) & Department.Replace("'", "''") & StringLookup.dc(-53324702) & Collector.Replace("'", "''") & StringLookup.dc(-53324046)
                 sqlQuery &= StringLookup.dc(-53324675)
 
                 dt_Cuenta = SqlHelper.ExecuteDatatable(sqlQuery, CONFIG.SystemConnectionString)
