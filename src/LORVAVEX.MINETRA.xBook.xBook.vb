@@ -29,14 +29,13 @@ Partial Public Class xBook
                 ' through the Catch below.
                 If trnh_TransID = String.Empty Or trnh_TransID.Trim = "-" Then
                     Return True
-                ElseIf trnh_TransID.Substring(0, 2).ToUpper = "**" Then
+                ElseIf trnh_TransID.StartsWith("**") Then
                     Return True
-                ElseIf trnh_TransID.Substring(0, 5).ToUpper = "VOID-" Then
+                ElseIf trnh_TransID.ToUpper.StartsWith("VOID-") Then
                     Return True
                 End If
             Catch
-                ' Substring throws when the ID is shorter than the prefix it tests, so any ID
-                ' under five characters that was not matched above passes here.
+                ' Only a Nothing ID, which throws on Trim above, passes here.
                 Return True
             End Try
 
@@ -58,7 +57,7 @@ Partial Public Class xBook
                 Return False
             End If
 
-            Dim sqla As String = String.Format("SELECT TRNH_RECID AS TRANSNO,TRNh_SeriesYear AS [YEAR],TRNh_SeriesNo SERIESNO, TRNh_BookID BOOKID FROM {0} i WHERE TRNh_SeriesNo = '{3}' and TRNh_SeriesYear ='{4}' AND TRNH_IsActive ='A'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), trnh_TransID.Substring(1).Replace("'", "''"), trnh_TransID.Substring(0, 1).Replace("'", "''"))
+            Dim sqla As String = String.Format("SELECT TRNH_RECID AS TRANSNO,TRNh_SeriesYear AS [YEAR],TRNh_SeriesNo SERIESNO, TRNh_BookID BOOKID FROM {0} i WHERE TRNh_SeriesNo = '{3}' and TRNh_SeriesYear ='{4}' AND TRNH_IsActive ='A'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), If(IsNumeric(trnh_TransID.Substring(0, 1)), trnh_TransID, trnh_TransID.Substring(1)).Replace("'", "''"), If(IsNumeric(trnh_TransID.Substring(0, 1)), String.Empty, trnh_TransID.Substring(0, 1)).Replace("'", "''"))
             dta = New DataTable
             dta = SqlHelper.ExecuteDatatable(sqla, CONFIG.SystemConnectionString)
             If dta.Rows.Count > 0 Then
@@ -95,8 +94,8 @@ Partial Public Class xBook
             gridview.CurrentRow.Cells("TRND_SERIESYEAR").Value = String.Empty
             gridview.CurrentRow.Cells("TRND_SERIESNO").Value = 0
             ' A purely numeric ID leaves the series year empty, and the queries below then match
-            ' an empty year.
-            If IsNumeric(trnd_Transid) Then
+            ' an empty year. A blank ID leaves both empty, and the row passes below.
+            If IsNumeric(trnd_Transid) Or trnd_Transid = String.Empty Then
                 gridview.CurrentRow.Cells("TRND_SERIESNO").Value = trnd_Transid
             Else
                 gridview.CurrentRow.Cells("TRND_SERIESYEAR").Value = trnd_Transid.Substring(0, 1)

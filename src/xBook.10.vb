@@ -33,11 +33,12 @@ Partial Public Class xBook
 
         Dim vobj As New BusinessLayer.CLS_Book_Document(CType(New CLS_Book, CLS_Book).GetBook(StringLookup.GetString(-53281204)))
         vobj.SetNumDocto(1) 'para obtener solo una hoja
-        Dim vss As String = linea.EditEntityRow.Item("ssol_ntipos").ToString.Trim
-        ' "-99" counts as no movement type chosen. The method returns True after the message.
-        If (vss = String.Empty Or vss = "-99") Then
+        ' Without an edit entity row the check below, after the container code, tells the user.
+        Dim vss As String = If(linea.EditEntityRow Is Nothing, Nothing, linea.EditEntityRow.Item("ssol_ntipos").ToString.Trim)
+        ' "-99" counts as no movement type chosen. The row is rejected after the message.
+        If vss IsNot Nothing AndAlso (vss = String.Empty Or vss = "-99") Then
             MessageBox.Show("Debe escoger un Tipo de Movimiento antes de agregar el detalle del documento.", String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
-            Return True
+            Return False
         End If
         Try
             If (Not String.IsNullOrEmpty(vRowDgv.CurrentRow.Cells("ccod_conte").Value)) AndAlso vRowDgv.CurrentRow.Cells("ccod_conte").Value.ToString.Trim <> String.Empty Then
@@ -232,12 +233,15 @@ Partial Public Class xBook
                                     End Try
                                 End If
                                 vcantNogestionados = vtotalSaldosBodOrig - vQtySaldoBodDest_Transparente
-                                ' Unlike the receipt transfer, this branch never rejects. It
-                                ' writes the pending quantity into the cell even when it is zero
-                                ' or negative, then continues.
+                                ' As in the receipt transfer, nothing left pending rejects the row.
                                 If vCant > vcantNogestionados Then
-                                    MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
-                                    vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                    If vcantNogestionados > 0 Then
+                                        MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
+                                        vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                    Else
+                                        MsgBox("No hay pendientes para gestionar")
+                                        Return False
+                                    End If
                                 End If
                                 vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
                             Else
@@ -273,9 +277,8 @@ Partial Public Class xBook
                                 vRow = vDataTable.Rows(0)
                                 vtotalSaldosBodOrig = CType(vRow.Item("nnum_conte"), Double)
                                 vsSolModo = linea.EditEntityRow.Item(StringLookup.GetString(-53331185)).ToString.Trim
-                                ' vModoEspecial1 is passed as the origin for both special types,
-                                ' 14 and 15.
-                                vSql = String.Format(StringLookup.GetString(-53331169), vId_bodDest.ToString, vCodtainSql, vModoEspecial1, vsSolModo.Replace("'", "''"))
+                                ' The special type itself, 14 or 15, is passed as the origin.
+                                vSql = String.Format(StringLookup.GetString(-53331169), vId_bodDest.ToString, vCodtainSql, CType(vssoltipo, Double), vsSolModo.Replace("'", "''"))
                                 vDataTableDest = ProcLorvavex.DataAccess.SqlHelper.ExecuteDatatable(vSql, ProcLorvavex.[GLOBAL].CONFIG.SystemConnectionString)
                                 If vDataTableDest IsNot Nothing AndAlso vDataTableDest.Rows.Count > 0 Then
                                     vRowDest = vDataTableDest.Rows(0)
@@ -287,8 +290,13 @@ Partial Public Class xBook
                                 End If
                                 vcantNogestionados = vtotalSaldosBodOrig - vQtySaldoBodDest_Transparente
                                 If vCant > vcantNogestionados Then
-                                    MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
-                                    vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                    If vcantNogestionados > 0 Then
+                                        MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
+                                        vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                    Else
+                                        MsgBox("No hay pendientes para gestionar")
+                                        Return False
+                                    End If
                                 End If
                                 vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
                             Else

@@ -247,13 +247,14 @@ Partial Public Class xBook
         oDocument.SetNumDocto(1)
 
         ' These are late-bound property reads on sender outside any Try. If a member is missing,
-        ' the exception goes to the caller.
-        Dim BookKeyCheck As String = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get),
-                                                StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString().Trim()
+        ' the exception goes to the caller. When the property returns Nothing, the check further
+        ' down tells the user.
+        Dim BookKeyCheck As String = If(CallByName(sender, StringLookup.dc(-53283274), CallType.Get) Is Nothing, Nothing, CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get),
+                                                StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString().Trim())
 
         ' A blank or placeholder book key only shows a notice and returns True, so the edit is not
         ' blocked.
-        If BookKeyCheck = String.Empty Or BookKeyCheck = StringLookup.dc(-53281877) Then
+        If BookKeyCheck IsNot Nothing AndAlso (BookKeyCheck = String.Empty Or BookKeyCheck = StringLookup.dc(-53281877)) Then
             MessageBox.Show(StringLookup.dc(-53322948), String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             Return True
         Else

@@ -88,8 +88,10 @@ Partial Public Class xBook
                             End If
 
 
-                            dblCnt = SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53333300), strUniDeSuc, strNumArt, strNumMon), CONFIG.SystemConnectionString)
-                            dblCntPend = SqlHelper.ExecuteScalar(String.Format(String.Concat("SELECT SUM(iNumUds) as Cantidad FROM Enc_Docs edo inner join cfgdoctos cfg on edo.iNumTDo = cfg.iNumTDo where iNumNom in (select iNumNom from ", strTipoServicio, StringLookup.dc(-53282626)), strNumArt), CONFIG.SystemConnectionString)
+                            dblCnt = SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53333300), strUniDeSuc.Replace("'", "''"), Replace(strNumArt, "'", "''"), strNumMon.Replace("'", "''")), CONFIG.SystemConnectionString)
+                            ' With no pending documents the sum is NULL, which counts as 0.
+                            Dim objCntPend As Object = SqlHelper.ExecuteScalar(String.Format(String.Concat("SELECT SUM(iNumUds) as Cantidad FROM Enc_Docs edo inner join cfgdoctos cfg on edo.iNumTDo = cfg.iNumTDo where iNumNom in (select iNumNom from ", strTipoServicio, StringLookup.dc(-53282626)), Replace(strNumArt, "'", "''")), CONFIG.SystemConnectionString)
+                            dblCntPend = If(IsDBNull(objCntPend), 0, objCntPend)
 
 
                             If Math.Round(CDbl(grdDat.CurrentRow.Cells("Cantidad").Value), 4) > Math.Round(dblCntPend + dblCnt, 4) Then
@@ -98,7 +100,7 @@ Partial Public Class xBook
                                 MsgBox(String.Format("La unidad de salida que se está intentando surtir está rebasando el existente de {0}, por favor verifique su existente, movimientos pendientes, SCDs en tránsito, pendientes de surtir, etc.", Math.Round(dblCntPend + dblCnt, 4)))
 
 
-                                grdDat.CurrentRow.Cells("Cantidad").Value = dblCntPend
+                                grdDat.CurrentRow.Cells("Cantidad").Value = Math.Round(dblCntPend + dblCnt, 4)
 
                                 Return False
 
@@ -120,7 +122,7 @@ Partial Public Class xBook
 
             Catch ex As Exception
                 MsgBox(String.Format(StringLookup.dc(-53330829), ex.Message))
-
+                Return False
             End Try
             Return True
 
@@ -246,6 +248,8 @@ Partial Public Class xBook
                                                       "mayores a {0}", dblMaxSug.ToString()), MsgBoxStyle.YesNo) = MsgBoxResult.Yes
 
                         End If
+
+                        Return True
 
                     Catch ex As Exception
 

@@ -176,9 +176,7 @@ Partial Public Class xBook
                         CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53328731), True)
                     End If
 
-                    If _SeguroDistribuido = StringLookup.dc(-53323873) Then
-                        _Seguro = _TotalArancel
-                    End If
+                    ' In the fixed mode the insurance stays the header amount read above.
 
                     ' For example, 1000 + 19 - 50 + 120 in summed tax gives 1089.
                     _TotalOrden = (_TotalOrdenGeneral + _Seguro) - _iTotalGastosOrden + _iOtros

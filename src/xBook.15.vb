@@ -54,6 +54,8 @@ Partial Public Class xBook
                     Else
                         allowed = False
                     End If
+                Else
+                    allowed = True
                 End If
             End If
         End If
@@ -99,6 +101,7 @@ Partial Public Class xBook
             End If
         Catch ex As Exception
             MsgBox(String.Format(StringLookup.dc(-53336454), ex.Message), MsgBoxStyle.OkOnly)
+            result = False
         End Try
         Return result
     End Function
@@ -146,6 +149,7 @@ Partial Public Class xBook
 
         Catch ex As Exception
             MsgBox(String.Format(StringLookup.dc(-53336678), ex.Message), MsgBoxStyle.OkOnly)
+            result = False
         End Try
 
         Return result
@@ -251,6 +255,7 @@ Partial Public Class xBook
             End If
         Catch ex As Exception
             MsgBox(String.Format(StringLookup.dc(-53335516), ex.Message), MsgBoxStyle.OkOnly)
+            result = False
         End Try
 
         Return result
@@ -305,6 +310,7 @@ Partial Public Class xBook
                 Return False
 
             End If
+            Return True
 
         Catch ex As Exception
             MsgBox(String.Format(StringLookup.dc(-53334233), ex.Message), MsgBoxStyle.OkOnly)

@@ -48,7 +48,8 @@ Partial Public Class xBook
                     ' the product followed by the current cell's value, used as a prefix.
                     sql.AppendFormat("'{0}{1}%'", producto.Replace("'", "''"), If(value, String.Empty).Replace("'", "''"))
                     Dim clave As String = SqlHelper.ExecuteScalar(sql.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
-                    grid.CurrentRow.Cells("ClaveProducto").Value = clave.ToString
+                    ' With no matching row the key cell is cleared.
+                    grid.CurrentRow.Cells("ClaveProducto").Value = If(clave, String.Empty)
                 End If
             End If
         Catch ex As Exception
@@ -132,12 +133,14 @@ Partial Public Class xBook
                                         FechIniEvento = CType(oCtrl.InnerControl, DateTimePicker).Value
                                     Catch ex As Exception
                                         MessageBox.Show("Hora de Inicio de Evento: " + ex.Message)
+                                        Return False
                                     End Try
                                 Case "HoraFinEvento"
                                     Try
                                         FechFinEvento = CType(oCtrl.InnerControl, DateTimePicker).Value
                                     Catch ex As Exception
                                         MessageBox.Show("Hora de Termino de Evento: " + ex.Message)
+                                        Return False
                                     End Try
                                 Case "DiasEvento"
                                     Try

@@ -171,7 +171,7 @@ Partial Public Class xBook
                 ' The procedure name is read from DatosAdicionales of the company record
                 ' classified as 60. If it is empty, the configuration message below is shown
                 ' instead.
-                Dim EmprStrSql As String = CStr(SqlHelper.ExecuteScalar("select rtrim(ltrim(DatosAdicionales)) from empr where ClasifEmpr=60", [GLOBAL].CONFIG.SystemConnectionString))
+                Dim EmprStrSql As String = Convert.ToString(SqlHelper.ExecuteScalar("select rtrim(ltrim(DatosAdicionales)) from empr where ClasifEmpr=60", [GLOBAL].CONFIG.SystemConnectionString))
                 If Not String.IsNullOrEmpty(EmprStrSql) Then
                     Dim dtblEstima As DataTable = Nothing
                     dtblEstima = SqlHelper.ExecuteDatatable("execute " & EmprStrSql & " 0,'ESTCCD'" & "exec spEstimaInfo '~'", [GLOBAL].CONFIG.SystemConnectionString)

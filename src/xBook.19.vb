@@ -184,7 +184,7 @@ Partial Public Class xBook
                     MessageBox.Show(String.Format(StringLookup.dc(-53219261), ex.Message))
                 End Try
                 folio = CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53219232)).ToString().Trim()
-                If tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219201)).Value.ToString().Trim() <> String.Empty Then
+                If Convert.ToString(tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219201)).Value).Trim() <> String.Empty Then
                     cla_prod = tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219201)).Value.ToString().Trim()
                 End If
             End If

@@ -44,6 +44,7 @@ Partial Public Class xBook
                     f.MasterDetail.DetailRecord.SetValue("total_amount", total_amount)
                 End If
             End If
+            Return True
 
         Catch ex As Exception
             MessageBox.Show(String.Format("Error calculando el registro del titulo {0}.", ex.Message))
@@ -55,7 +56,7 @@ Partial Public Class xBook
             Dim ct_base As String = String.Empty
             Dim ct_short_name As String = String.Empty
 
-            If Not f.MasterDetail.HeaderRecord Is Nothing Then
+            If Not f.MasterDetail.HeaderRecord Is Nothing And Not f.MasterDetail.DetailRecord Is Nothing Then
                 ct_base = f.MasterDetail.HeaderRecord.Item("ct_base").ToString.Trim
                 ct_short_name = f.MasterDetail.DetailRecord.Item("ct_short_name").ToString.Trim
 

@@ -21,10 +21,11 @@ Partial Public Class xBook
                 ' than raised.
                 Dim referencia As Object = destino.Parent.Parent
                 If referencia IsNot Nothing Then
-                    referencia.ManagerControl.setValue("", capital)
-                    referencia.ManagerControl.setValue("", interes)
+                    referencia.ManagerControl.setValue(gc.xConstantes.z_Capital, capital)
+                    referencia.ManagerControl.setValue(gc.xConstantes.z_Interes, interes)
                 End If
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("extraerValoresAfectacion {0}", ex.Message))
         End Try

@@ -84,7 +84,6 @@ Partial Public Class xBook
         Dim vSQL As New StringBuilder("SELECT ND_CuentaContable,CO_BienInmueble,CO_Acreedor AS Acreedor,Icpp_Pais ")
         vSQL.AppendLine()
         vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
-        vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
         vSQL.AppendLine("WHERE ")
         vSQL.AppendLine("(NO_CLASIFICADO=0) AND ")
         vSQL.AppendLine("(CO_SALDO!='_') AND (CO_CLASE ='_' AND NO_CONSECUTIVO='_') ")
@@ -121,7 +120,6 @@ Partial Public Class xBook
         vSQL = New StringBuilder("SELECT ND_CuentaContable,CO_BienInmueble,CO_Acreedor AS Acreedor,Icpp_Pais ")
         vSQL.AppendLine()
         vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
-        vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
         vSQL.AppendLine("WHERE ")
         vSQL.AppendLine("(NO_CLASIFICADO=0) AND ")
         vSQL.AppendLine("(CO_SALDO!='_') AND (CO_CLASE ='_' AND NO_CONSECUTIVO='_') ")
@@ -141,14 +139,13 @@ Partial Public Class xBook
         vSQL = New StringBuilder("SELECT ND_CuentaContable,CO_BienInmueble,CO_Acreedor AS Acreedor,Icpp_Pais ")
         vSQL.AppendLine()
         vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
-        vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
         vSQL.AppendLine("WHERE ")
         vSQL.AppendLine("(NO_CLASIFICADO=0) AND ")
         vSQL.AppendLine("(CO_SALDO!='_') AND (CO_CLASE ='_' AND NO_CONSECUTIVO='_') ")
         ' CO_RUBRO is compared as text, so BETWEEN is lexical. A three-character '122' and a
         ' five-character '12150' both sort inside '1215'–'1229'.
-        vSQL.AppendLine("AND ( CO_RUBRO BETWEEN '1215' AND '1229' OR CO_RUBRO BETWEEN '1235' AND '1349' OR CO_RUBRO BETWEEN '1411' AND '1429' OR CO_RUBRO BETWEEN '1441' AND '1449' ) ")
-        vSQL.AppendLine(" OR ( CO_RUBRO BETWEEN '2431' AND '2449' OR CO_RUBRO BETWEEN '2531' AND '2599' OR CO_RUBRO BETWEEN '1521' AND '1529' OR CO_RUBRO BETWEEN '1531' AND '1539' OR CO_RUBRO BETWEEN '2531' AND '2539' ) ")
+        vSQL.AppendLine("AND (( CO_RUBRO BETWEEN '1215' AND '1229' OR CO_RUBRO BETWEEN '1235' AND '1349' OR CO_RUBRO BETWEEN '1411' AND '1429' OR CO_RUBRO BETWEEN '1441' AND '1449' ) ")
+        vSQL.AppendLine(" OR ( CO_RUBRO BETWEEN '2431' AND '2449' OR CO_RUBRO BETWEEN '2531' AND '2599' OR CO_RUBRO BETWEEN '1521' AND '1529' OR CO_RUBRO BETWEEN '1531' AND '1539' OR CO_RUBRO BETWEEN '2531' AND '2539' )) ")
         dr = dtReport.NewRow
         dr("id") = 11
         dr("title") = "Precarga de saldos iniciales"
@@ -191,6 +188,7 @@ Partial Public Class xBook
         'ACTUALIZACION DE CLAVE DEL ACREEDOR AL FOLIO DEL DERECHO
         vSQL = New StringBuilder("SELECT ND_CuentaContable,CO_BienInmueble,CO_Acreedor AS Acreedor,Icpp_Pais  ")
         vSQL.AppendLine()
+        vSQL.AppendLine("FROM ST_Vw_Saldos_ ")
         vSQL.AppendLine("WHERE  ")
         vSQL.AppendLine("(NO_CLASIFICADO=0) AND  ")
         vSQL.AppendLine("(CO_SALDO!='_') AND (CO_CLASE !='_' AND NO_CONSECUTIVO !='_')  ")
@@ -391,7 +389,7 @@ Partial Public Class xBook
     ''' </summary>
     Private Shared Function ValidateRegexField(ByVal objControl As Object) As Boolean
         Try
-            Dim strRFC As String = "^[A-Za-z]{3}([01][0-9])?(?:([03][013578]|1[02])(?:0[1-9]|[12][0-9]|3[01])|(02)(?:0[1-9]|[12][0-9]))(?:[A-Za-z0-9]{2})?[A-Za-z0-9]{2}[aA0-9]$"
+            Dim strRFC As String = "^[A-Za-z]{3}([01][0-9])?(?:(0[13578]|1[02])(?:0[1-9]|[12][0-9]|3[01])|(0[469]|11)(?:0[1-9]|[12][0-9]|30)|(02)(?:0[1-9]|[12][0-9]))(?:[A-Za-z0-9]{2})?[A-Za-z0-9]{2}[aA0-9]$"
             Dim mRFC = Regex.Match(objControl.Text, strRFC)
             If objControl.Text <> String.Empty AndAlso mRFC.Success = False Then
                 MsgBox("Formato de RFC no valido")
@@ -451,7 +449,7 @@ Partial Public Class xBook
             MsgBox("El consecutivo ha cambiado, han capturado un registro nuevo")
             ' Single quotes in Codigo are doubled before it goes into the literal. O'B becomes
             ' O''B, so it cannot close the string early.
-            mConsecConsult = SqlHelper.ExecuteScalar(String.Format("SELECT ISNULL(top 1  NO_CONSECUTIVO,0) FROM [{0}].[DBO].BI_DATOSGENERALES where cuenta_id_='{1}'", mCuenta_id_, Replace(Codigo, "'", "''")), CONFIG.SystemConnectionString)
+            mConsecConsult = SqlHelper.ExecuteScalar(String.Format("SELECT top 1 ISNULL(NO_CONSECUTIVO,0) FROM [{0}].[DBO].BI_DATOSGENERALES where cuenta_id_='{1}'", mCuenta_id_, Replace(Codigo, "'", "''")), CONFIG.SystemConnectionString)
 
             ' A result of 0 means no consecutive is stored for this code, so there is nothing
             ' to conflict with.

@@ -135,10 +135,10 @@ Partial Public Class xBook
                                 If (Not dsDatosResult Is Nothing) AndAlso (dsDatosResult.Rows.Count > 0) Then
                                     MessageBox.Show("DATOS GUARDADOS CORRECTAMENTE", "VACIADO AL VECTOR DE LA INFORMACIÓN", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     For Each Control In frm.Controls
-                                        ' Only the control tagged FORTYPENAS whose name matches
-                                        ' BSO_IDTBVARIABLEUI has its old-date text cleared.
+                                        ' A control tagged FORTYPENAS whose name matches
+                                        ' BSO_IDTBVARIABLEUI clears the form's old-date text.
                                         If (Not (CType(Control, Control).Tag Is Nothing)) AndAlso (GetType(String).Equals(CType(Control, Control).Tag.GetType)) AndAlso CType(Control, Control).Tag = "FORTYPENAS" AndAlso Control.Name.ToString.Trim.ToUpper = xrDatos.Item("BSO_IDTBVARIABLEUI").ToString.Trim.ToUpper Then
-                                            Control.txtValueStartOldDate.Text = String.Empty
+                                            frm.txtValueStartOldDate.Text = String.Empty
                                         End If
                                     Next
                                     ' False here means an active record already overlaps the

@@ -75,7 +75,7 @@ Partial Public Class xBook
             functionReturnValue = True
         Catch ex As Exception
 
-            MessageBox.Show(String.Format(StringLookup.dc(-53324452) & ex.Message))
+            MessageBox.Show(StringLookup.dc(-53324452) & ex.Message)
 
         End Try
         Return functionReturnValue

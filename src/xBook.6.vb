@@ -297,7 +297,7 @@ Partial Public Class xBook
             cdoc = New CLS_Book_Document(New CLS_Book().GetBook(COLUNA_BOOK_CODIGO))
             cdoc.SetNumDocto(1)
 
-            If cdoc.dtEnc IsNot Nothing AndAlso cdoc.dtEnc.Rows.Count > 0 AndAlso cdoc.dtEnc.Rows(0)(BOOK_ENCARGOS_ROTULO_REGISTRO_SERVICO) = strSubCodigo AndAlso Not String.IsNullOrEmpty(CStr(dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_VALOR_ENCARGO).Value)) AndAlso dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_VALOR_ENCARGO).Value.ToString().Trim() <> String.Empty Then
+            If cdoc.dtEnc IsNot Nothing AndAlso cdoc.dtEnc.Rows.Count > 0 AndAlso cdoc.dtEnc.Rows(0)(BOOK_ENCARGOS_ROTULO_REGISTRO_SERVICO) = strSubCodigo AndAlso Not String.IsNullOrEmpty(Convert.ToString(dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_VALOR_ENCARGO).Value)) AndAlso dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_VALOR_ENCARGO).Value.ToString().Trim() <> String.Empty Then
 
                 dblValor = 0
 

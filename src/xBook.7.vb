@@ -11,9 +11,9 @@ Partial Public Class xBook
 
             Dim tipoDescuento As String = CallByName(CallByName([as], StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322282)).ToString.Trim()
             Dim valorDescuento As Double = 0
-            ' This read has no local fallback, unlike the amounts below. A non-numeric value
-            ' aborts the whole calculation.
-            valorDescuento = CDbl(CallByName(CallByName([as], StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270)).ToString.Trim())
+            ' An empty value means no discount. A non-numeric value aborts the whole calculation.
+            Dim textoDescuento As String = CallByName(CallByName([as], StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270)).ToString.Trim()
+            If textoDescuento <> String.Empty Then valorDescuento = CDbl(textoDescuento)
 
             Dim tipoImpuesto As String = CallByName(CallByName([as], StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322723)).ToString.Trim()
 

@@ -129,11 +129,11 @@ Partial Public Class xBook
         End Try
 
         Try
-            Call CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim()
+            Dim tmpOwner As String = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim()
             DocumentoAutorizacion = New CLS_Book_Document(New CLS_Book().GetBook("BK000"))
             DocumentoAutorizacion.SetNumDocto(1)
 
-            If Not DocumentoAutorizacion.dtEnc Is Nothing AndAlso DocumentoAutorizacion.dtEnc.Rows.Count > 0 AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item("SerieOwner") AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("UsrNumSerie").Value) AndAlso dgv.CurrentRow.Cells("UsrNumSerie").Value.ToString.Trim <> String.Empty AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value) AndAlso dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value.ToString.Trim <> String.Empty Then
+            If Not DocumentoAutorizacion.dtEnc Is Nothing AndAlso DocumentoAutorizacion.dtEnc.Rows.Count > 0 AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item("SerieOwner") = tmpOwner AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("UsrNumSerie").Value) AndAlso dgv.CurrentRow.Cells("UsrNumSerie").Value.ToString.Trim <> String.Empty AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value) AndAlso dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value.ToString.Trim <> String.Empty Then
                 Dim tmpUserSerie As String = String.Empty
                 Dim tmpTotAuth As String = String.Empty
                 ' The first lookup yields a series. The second maps that series and the row number
@@ -228,7 +228,7 @@ Partial Public Class xBook
                     ' Range limits apply only when the book header marks this case and its owner
                     ' field matches the key just read. Otherwise only the deviation checks below
                     ' run.
-                    If DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53329504)) = StringLookup.dc(-53288017) AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53280850)) = numClave.ToString Then
+                    If DocumentoAutorizacion.dtEnc.Rows.Count > 0 AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53329504)) = StringLookup.dc(-53288017) AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53280850)) = numClave.ToString Then
                         tmpSql = StringLookup.dc(-53282334)
                         dtParam = SqlHelper.ExecuteDatatable(tmpSql, CONFIG.SystemConnectionString)
                         tmpSql = String.Format(StringLookup.dc(-53282669) & dtParam.Rows(0).Item(StringLookup.dc(-53282644)).ToString.Trim & StringLookup.dc(-53282626), Replace(tmpSerie, "'", "''"))
@@ -279,7 +279,7 @@ Partial Public Class xBook
                     End If
 
                     Try
-                        If DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53280850)) = numClave.ToString Then
+                        If DocumentoAutorizacion.dtEnc.Rows.Count > 0 AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53280850)) = numClave.ToString Then
                             tmpAuth = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53323104)).ToString.Trim
                             If tmpAuth = String.Empty Or tmpAuth = String.Empty Then
                                 MsgBox(StringLookup.dc(-53323075))

@@ -196,10 +196,8 @@ Partial Public Class xBook
                                         ' DataTable.
                                         Dim dt As DataTable = DirectCast(dgvItems.DataSource, DataTable)
                                         Dim drows As DataRow() = dt.Select(String.Empty, String.Empty, DataViewRowState.CurrentRows)
-                                        ' Lines are merged only into a grid with no current rows.
-                                        ' If the grid already has rows, only the totals below are
-                                        ' recomputed.
-                                        If drows.Count() = 0 Then
+                                        ' The lines already in the grid are deleted before the
+                                        ' document's lines are loaded.
 
                                             If Not drows Is Nothing Then
                                                 If drows.Length > 0 Then
@@ -279,17 +277,15 @@ Partial Public Class xBook
                                                 End If
                                             End If
 
-                                        End If
-
                                         Dim sum_monTotLine As Double = 0
                                         Dim sum_monNetSum As Double = 0
                                         Dim sum_mondisc As Double = 0
 
                                         Dim rowT As DataRow
 
-                                        ' The totals cover every row in the table, not just the
-                                        ' rows added in this call.
-                                        For Each rowT In dt.Rows
+                                        ' The totals cover every current row in the table, the
+                                        ' deleted lines left out.
+                                        For Each rowT In dt.Select(String.Empty, String.Empty, DataViewRowState.CurrentRows)
                                             sum_monNetSum = sum_monNetSum + CDbl(rowT("monTotLine"))
                                             sum_mondisc = sum_mondisc + CDbl(rowT("monDiscLine"))
                                             sum_monTotLine = sum_monTotLine + CDbl(rowT("monMarkLine"))

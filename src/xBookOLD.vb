@@ -152,8 +152,8 @@ Partial Public Class xBook
             Dim DesFin As Double = 0.0
 
             'Procesar detalle
-            If Not do_DGV.CurrentRow.Cells("monto").ToString.Trim = String.Empty Then
-                If Not do_DGV.CurrentRow.Cells("cantidad").ToString.Trim = String.Empty Then
+            If Not Convert.ToString(do_DGV.CurrentRow.Cells("monto").Value).Trim = String.Empty Then
+                If Not Convert.ToString(do_DGV.CurrentRow.Cells("cantidad").Value).Trim = String.Empty Then
 
                     If Not IsDBNull(do_DGV.CurrentRow.Cells("monto").Value) Then
                         If Not IsDBNull(do_DGV.CurrentRow.Cells("cantidad").Value) Then

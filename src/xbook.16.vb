@@ -168,7 +168,7 @@ Partial Public Class xBook
                 ' Decimal.Round with no mode rounds a midpoint to the even digit. Example: 12.345
                 ' + 0.1 = 12.445, which becomes 12.44, not 12.45. The result is written back as a
                 ' string.
-                Dim importe As Decimal = Decimal.Round(Convert.ToDecimal(item.Field.Value) + Convert.ToDecimal("0.1"), 2)
+                Dim importe As Decimal = Decimal.Round(Convert.ToDecimal(item.Field.Value) + 0.1D, 2)
                 item.Field.Value = importe.ToString()
             End If
 

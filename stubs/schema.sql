@@ -19,6 +19,11 @@ CREATE TABLE SBOCONFIG (IDCONFIG INTEGER PRIMARY KEY, IDPreco INTEGER);
 CREATE TABLE CADMAT_PRECOS (IDPreco INTEGER, IDMaterial TEXT, IDGrupo TEXT, IDSubGrupo TEXT, Descricao TEXT, UND TEXT,
     DescUnid TEXT, aliquota_ISSQN DOUBLE, Quant DOUBLE, Unitario DOUBLE);
 
+-- Balances view that the report catalogue's SQL reads (xBook.3)
+CREATE TABLE ST_Vw_Saldos_ (NO_CLASIFICADO INTEGER, CO_CLASE TEXT, NO_CONSECUTIVO TEXT, CO_EJE TEXT, CO_ProGasto TEXT, CO_PARTIDA TEXT,
+    CO_AUXILIAR_1 TEXT, ND_CuentaContable TEXT, CO_BienInmueble TEXT, CO_Acreedor TEXT, Icpp_Pais TEXT, CO_SALDO TEXT,
+    ND_AvanceIngresos DOUBLE, CO_RUBRO TEXT, ND_SUBCUENTA TEXT, ND_CargosOriginales DOUBLE, ND_AbonosOriginales DOUBLE);
+
 -- Product keys (xBook.17)
 CREATE TABLE CPCopa (vwProductKey TEXT, ConceptClaveSAT TEXT);
 

@@ -30,4 +30,16 @@ Public Class CatalogueTests
         Assert.StartsWith("SELECT * FROM ST_Vw_Saldos_ WHERE ", catalogo.Rows(0)("SQL").ToString)
     End Sub
 
+    <Fact>
+    Public Sub ReportSqlReadsTheViewOnceAndKeepsItsFilters()
+        Dim catalogo As DataTable = XB.Get_Funcion_Avanzada_(String.Empty)
+        For Each fila As DataRow In catalogo.Select("SQL <> ''")
+            Assert.Equal(1, Text.RegularExpressions.Regex.Matches(fila("SQL").ToString, "\bFROM ST_Vw_Saldos_").Count)
+        Next
+        NewDatabase()
+        Exec("INSERT INTO ST_Vw_Saldos_ (ND_CuentaContable, NO_CLASIFICADO, CO_SALDO, CO_CLASE, NO_CONSECUTIVO, CO_RUBRO) VALUES ('A', 0, 'S', '_', '_', '2440'), ('B', 1, 'S', '_', '_', '2440')")
+        Dim saldos As DataTable = SqlHelper.ExecuteDatatable(catalogo.Select("id = '11'").Single()("SQL").ToString, [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"A"}, saldos.Rows.Cast(Of DataRow).Select(Function(r) r("ND_CuentaContable").ToString).ToArray)
+    End Sub
+
 End Class

@@ -52,6 +52,10 @@ Public Class ExtraChargeTests
         Dim grid As DataGridView = NewGrid(Colunas, 0, New Object() {12, 0, 0, 1, 0})
         Assert.True(Validate(livro, grid, "-53299060", dialogos))
         Assert.Equal(12.0, grid.CurrentRow.Cells("Valor").Value)
+        grid = NewGrid(Colunas, 0, New Object() {DBNull.Value, 0, 0, 1, 7})
+        Assert.True(Validate(livro, grid, "-53299060", dialogos))
+        Assert.Empty(dialogos)
+        Assert.Equal(7, grid.CurrentRow.Cells("Valor").Value)
     End Sub
 
     <Fact>

@@ -13,7 +13,7 @@ Public Class HiddenPathTests
         "V -53298640 False", "V -53298916 False", "V -53298861 False", "V -53298743 False", "V -53298705 False",
         "V -53299199 False", "V -53298996 False", "V -53298954 False", "V -53297398 False", "V -53297363 False",
         "V -53297333 False", "V -53297292 False", "V -53297249 False", "V -53297223 False",
-        "V -53298311 True", "V -53298595 True", "V -53298543 True", "V -53298503 True",
+        "V -53298311 False", "V -53298595 False", "V -53298543 False", "V -53298503 False",
         "V -53298563 silent-False", "V -53299030 silent-True",
         "V -53299723 throws", "V -53298352 throws", "V -53298260 throws", "V -53298796 throws",
         "F -53310640 False", "F -53310601 False", "F -53310577 False", "F -53310548 False", "F -53310759 False",
@@ -46,6 +46,14 @@ Public Class HiddenPathTests
         Finally
             IO.File.Delete(proyectos)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub BlankTransactionIdPassesWithoutALookup()
+        Dim dialogos As List(Of String) = Nothing
+        Dim grid As DataGridView = NewGrid("TRND_TRANSID,TRND_SERIESYEAR,TRND_SERIESNO", 0, New Object() {"", Nothing, Nothing})
+        Assert.True(Validate(New Object, grid, "-53298705", dialogos))
+        Assert.Empty(dialogos)
     End Sub
 
     <Fact>

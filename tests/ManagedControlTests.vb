@@ -14,7 +14,8 @@ Public Class ManagedControlTests
         Dim destino As New ObjetoSimple With {.ManagerControl = New ManagerControl}
         Dim control As New ObjetoSimple With {.Parent = New ObjetoSimple With {.Parent = destino}}
         XB.Funcion_Avanzada_(origen, control, "-53311153")
-        Assert.Equal("50", destino.ManagerControl.Values(""))
+        Assert.Equal("1000", destino.ManagerControl.Values("Capital"))
+        Assert.Equal("50", destino.ManagerControl.Values("Interes"))
 
         gestor.ManagerControl.Attributes.Remove("Interes")
         Dim dialogos = Answering(Sub() XB.Funcion_Avanzada_(origen, control, "-53311153"))

@@ -52,6 +52,15 @@ Public Class PageAndFieldTests
         item.Field.Value = "0.005"
         Assert.True(XB.Validacion_Avanzada_(Nothing, item, "-53299167"))
         Assert.Equal("0.10", item.Field.Value)
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            item.Field.Value = 12.345D
+            Assert.True(XB.Validacion_Avanzada_(Nothing, item, "-53299167"))
+            Assert.Equal("12,44", item.Field.Value)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
         item.Field.Value = "x"
         dialogos = Answering(Sub() Assert.False(XB.Validacion_Avanzada_(Nothing, item, "-53299167")))
         Assert.Contains("ERROR EN SetFormatoPage", dialogos.Single)

@@ -13,7 +13,7 @@ Public Class ParameterRecordTests
     Private Function Form(ByVal inicio As Date, ByVal fin As Date, ByVal combo As String) As ParameterForm
         Dim frm As New ParameterForm
         frm.Controls.Add(New DateTimePicker With {.Name = "BSO_VALUEENDTIME", .Tag = "FORTYPENAS", .Value = #1/1/2026#})
-        frm.Controls.Add(New TextBox With {.Name = "txtVariable", .Tag = "FORIDTBVARIABLEUI", .Text = "V1"})
+        frm.Controls.Add(New TextBox With {.Name = "txtVariable", .Tag = "FORTYPENAS", .Text = "V1"})
         frm.Controls.Add(New DateTimePicker With {.Name = "dtpInicio", .Tag = "FORSTARTDATE", .Value = inicio})
         frm.Controls.Add(New DateTimePicker With {.Name = "dtpFin", .Tag = "FORSTARTDATE", .Value = fin})
         frm.cmbBSO_VALUE01.DataSource = {combo}
@@ -25,9 +25,11 @@ Public Class ParameterRecordTests
     Public Sub SaveFormRecordFindsAnOverlappingRecord()
         Dim resultado As Boolean = True
         Dim frm As ParameterForm = Form(#3/10/2026#, #3/25/2026#, "0")
+        frm.txtValueStartOldDate.Text = "2026-03-01"
         Dim dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(frm, frm, "-53299784"))
         Assert.False(resultado)
         Assert.Equal("VACIADO AL VECTOR DE LA INFORMACIÓN|DATOS GUARDADOS CORRECTAMENTE", dialogos.Single)
+        Assert.Equal(String.Empty, frm.txtValueStartOldDate.Text)
 
         frm = Form(#4/1/2026#, #4/30/2026#, "0")
         dialogos = Answering(Sub() resultado = XB.Validacion_Avanzada_(frm, frm, "-53299784"))

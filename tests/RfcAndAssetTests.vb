@@ -34,6 +34,8 @@ Public Class RfcAndAssetTests
     Public Sub RegexFieldRejectsAMalformedRfc()
         Dim dialogos As List(Of String) = Nothing
         Assert.True(Validate(Nothing, New TextBox With {.Text = "ABC0101150A1"}, "-53299867", dialogos))
+        Assert.True(Validate(Nothing, New TextBox With {.Text = "ABC150430XY1"}, "-53299867", dialogos))
+        Assert.False(Validate(Nothing, New TextBox With {.Text = "ABC013315XY1"}, "-53299867", dialogos))
         Assert.True(Validate(Nothing, New TextBox, "-53299867", dialogos))
         Assert.False(Validate(Nothing, New TextBox With {.Text = "ABC"}, "-53299867", dialogos))
         Assert.Contains("Formato de RFC no valido", dialogos.Single)

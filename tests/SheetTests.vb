@@ -29,6 +29,10 @@ Public Class SheetTests
         grid.CurrentCell = grid.CurrentRow.Cells("ClaveProducto")
         XB.Funcion_Avanzada_(libro, grid, "-53312434")
         Assert.Equal("43211500", grid.CurrentRow.Cells("ClaveProducto").Value)
+
+        grid.CurrentCell.Value = "-9"
+        Assert.Empty(Answering(Sub() XB.Funcion_Avanzada_(libro, grid, "-53312434")))
+        Assert.Equal(String.Empty, grid.CurrentRow.Cells("ClaveProducto").Value)
     End Sub
 
     <Fact>

@@ -13,7 +13,7 @@ Public Class TitleRecordTests
         forma.MasterDetail.DetailRecord.SetValue("ct_logic", "L1")
         For Each caso In {"=100", "ct_logic=100", "ct_base=80", "ct_short_name=60"}
             forma.MasterDetail.HeaderRecord.SetValue("ct_base", caso.Split("="c)(0))
-            XB.Funcion_Avanzada_(forma, Nothing, "-53310528")
+            Assert.True(XB.Funcion_Avanzada_(forma, Nothing, "-53310528"))
             Assert.Equal(CDbl(caso.Split("="c)(1)), forma.MasterDetail.DetailRecord("total_amount"))
         Next
     End Sub
