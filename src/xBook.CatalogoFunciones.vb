@@ -368,7 +368,7 @@ Partial Public Class xBook
     ''' pass; 5 and above are rejected with a message. If nothing is selected, the failing
     ''' member access lands in the catch.
     ''' </summary>
-    Private Shared Function IsLessThanFive(ByVal pobjControl As Object) As Boolean
+    Private Shared Function ValidateAssetStatus(ByVal pobjControl As Object) As Boolean
         Try
             If pobjControl.SelectedItem.Id_ < 5 Then
                 Return True

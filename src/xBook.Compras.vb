@@ -31,31 +31,31 @@ Partial Public Class xBook
                                     If Not String.IsNullOrEmpty(do_DGV.CurrentRow.Cells("monto").Value) Then
                                         If Not do_DGV.CurrentRow.Cells("monto").Value.ToString.Trim = String.Empty Then
                                             'variables
-                                            Dim PR As Double = 0.0
-                                            Dim PreUntOri As Double = 0.0
-                                            Dim VDesFinAdi As Double = 0.0
+                                            Dim PrecioUnitario As Double = 0.0
+                                            Dim Monto As Double = 0.0
+                                            Dim PrecioOriginal As Double = 0.0
 
-                                            PR = do_DGV.CurrentRow.Cells("precio_unitario").Value 'Precio unitario
+                                            PrecioUnitario = do_DGV.CurrentRow.Cells("precio_unitario").Value 'Precio unitario
                                             'Precio unitario menor a 0
-                                            If PR < 0 Then
+                                            If PrecioUnitario < 0 Then
                                                 MsgBox("El precio unitario no puede ser menor a 0.")
                                                 Return False
                                             End If
                                             ' The fallback price comes from "monto", so a
                                             ' rejected price is replaced with that cell's value.
-                                            PreUntOri = do_DGV.CurrentRow.Cells("monto").Value
-                                            VDesFinAdi = do_DGV.CurrentRow.Cells("precio_unitario_ori").Value 'Precio unitario original
+                                            Monto = do_DGV.CurrentRow.Cells("monto").Value
+                                            PrecioOriginal = do_DGV.CurrentRow.Cells("precio_unitario_ori").Value 'Precio unitario original
                                             'Precio unitario mayor al precio original
 
-                                            If PR > VDesFinAdi Then
+                                            If PrecioUnitario > PrecioOriginal Then
                                                 MsgBox("El valor del precio unitario no puede ser mayor al precio original.")
-                                                do_DGV.CurrentRow.Cells("precio_unitario").Value = PreUntOri
+                                                do_DGV.CurrentRow.Cells("precio_unitario").Value = Monto
                                                 Return False
                                             End If
-                                            do_DGV.CurrentRow.Cells("precio_unitario_neto").Value = PR
+                                            do_DGV.CurrentRow.Cells("precio_unitario_neto").Value = PrecioUnitario
                                             ' Example: monto 100 and price 80 store 20 as the
                                             ' reduction.
-                                            do_DGV.CurrentRow.Cells("por_desc_fin").Value = PreUntOri - PR
+                                            do_DGV.CurrentRow.Cells("por_desc_fin").Value = Monto - PrecioUnitario
                                         End If
                                     End If
                                 End If
@@ -139,17 +139,17 @@ Partial Public Class xBook
             Dim Subtotal As Double = 0.0
             Dim TotalGeneral As Double = 0.0
             Dim TotalDescComercial As Double = 0.0
-            Dim PorcRetIca As Double = 0.0
+            Dim ValorDescComercial As Double = 0.0
             Dim TipoDescComercial As String = owner.Fields.GetText("cIngred_D3").ToString.Trim
             If Not String.IsNullOrEmpty(owner.Fields.GetText("cIngred_D1")) Then
                 ' The same field serves as a percentage or a fixed amount, depending on
                 ' cIngred_D3.
-                PorcRetIca = owner.Fields.GetText("cIngred_D1")
+                ValorDescComercial = owner.Fields.GetText("cIngred_D1")
             End If
 
             Dim SubtotalImponible As Double = 0.0
-            Dim DescuentoFinancierp As Double = 0.0
-            Dim DesFin As Double = 0.0
+            Dim Cantidad As Double = 0.0
+            Dim TotalLinea As Double = 0.0
 
             'Procesar detalle
             If Not Convert.ToString(do_DGV.CurrentRow.Cells("monto").Value).Trim = String.Empty Then
@@ -174,7 +174,7 @@ Partial Public Class xBook
                                 End If
                             End If
 
-                            DescuentoFinancierp = do_DGV.CurrentRow.Cells("cantidad").Value
+                            Cantidad = do_DGV.CurrentRow.Cells("cantidad").Value
                             Dim DesF As String = owner.Fields.GetText("cIngred_D2").ToString.Trim
 
                             Dim DesFinAdi As Double
@@ -192,9 +192,9 @@ Partial Public Class xBook
                             End Try
                             ' "cantidad" is the quantity. Line total = base * quantity, e.g.
                             ' 12.5 * 4 = 50.
-                            DesFin = SubtotalImponible * DescuentoFinancierp
+                            TotalLinea = SubtotalImponible * Cantidad
 
-                            do_DGV.CurrentRow.Cells("por_desc_fin_total").Value = Math.Round(DesFin, 5)
+                            do_DGV.CurrentRow.Cells("por_desc_fin_total").Value = Math.Round(TotalLinea, 5)
 
                             Dim PDD As Double = 0.0
                             Dim PDC As Double = 0.0
@@ -206,8 +206,8 @@ Partial Public Class xBook
                             End If
                             ' Percentages are applied to the line total. Example: 10% of 50 =
                             ' 5.
-                            DescuentoComercial = Math.Round(((PDD / 100) * (SubtotalImponible * DescuentoFinancierp)), 5)
-                            DFA = Math.Round(((PDC / 100) * (SubtotalImponible * DescuentoFinancierp)), 5)
+                            DescuentoComercial = Math.Round(((PDD / 100) * (SubtotalImponible * Cantidad)), 5)
+                            DFA = Math.Round(((PDC / 100) * (SubtotalImponible * Cantidad)), 5)
                             '=====================================
                             do_DGV.CurrentRow.Cells("desc_fin_1").Value = DescuentoComercial
                             do_DGV.CurrentRow.Cells("desc_fin_2").Value = DFA
@@ -251,9 +251,9 @@ Partial Public Class xBook
                                 Case " - "
                                     TotalDescComercial = 0.0
                                 Case "DTS"
-                                    TotalDescComercial = Subtotal * (PorcRetIca / 100)
+                                    TotalDescComercial = Subtotal * (ValorDescComercial / 100)
                                 Case "DCT"
-                                    TotalDescComercial = PorcRetIca
+                                    TotalDescComercial = ValorDescComercial
                             End Select
 
                             ' Under "DTS" the financial discount is taken after the commercial

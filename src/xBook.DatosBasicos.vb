@@ -10,7 +10,7 @@ Partial Public Class xBook
     ''' must be numeric, have the exact length, and pass check digits chosen by its third digit.
     ''' When the looked-up object is Nothing, the value is accepted without checks.
     ''' </summary>
-    Private Shared Function ValidateCitizenRecord(ByVal ctrl As Object, ByVal val2 As Object) As Boolean
+    Private Shared Function ValidateCitizenRecord(ByVal ctrl As Object, ByVal sender As Object) As Boolean
         Try
             If CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
                 Dim strValor As String = CallByName(CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53326993)).ToString.Trim
@@ -33,18 +33,16 @@ Partial Public Class xBook
                         Return False
                     End If
 
-                    Dim ctrlStrPrimerDigito As String = String.Empty
-                    ' Despite the name, this is the third character, and it selects the checks
-                    ' below.
-                    ctrlStrPrimerDigito = Mid(strValor, 3, 1)
+                    ' The third character selects the checks below.
+                    Dim ctrlStrTercerDigito As String = Mid(strValor, 3, 1)
                     ' A third digit below 6 also requires the first ten characters to pass
                     ' IsValidTenDigitCode. The string is converted to a number for the comparison.
-                    If ctrlStrPrimerDigito < 6 AndAlso Not IsValidTenDigitCode(Mid(strValor, 1, 10)) Then
+                    If ctrlStrTercerDigito < 6 AndAlso Not IsValidTenDigitCode(Mid(strValor, 1, 10)) Then
                         MessageBox.Show(StringLookup.dc(-53327274), String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Return False
                     End If
 
-                    Select Case ctrlStrPrimerDigito
+                    Select Case ctrlStrTercerDigito
 
                         Case StringLookup.dc(-53324257)
                             If Not HasValidNineDigitChecksum(strValor) Then
@@ -61,9 +59,9 @@ Partial Public Class xBook
 
                     ' Third digits 7 and 8 are rejected here, after any checksum case above has
                     ' already run.
-                    If Not (CDbl(ctrlStrPrimerDigito) < 6 Or
-                            CDbl(ctrlStrPrimerDigito) = 6 Or
-                            CDbl(ctrlStrPrimerDigito) = 9) Then
+                    If Not (CDbl(ctrlStrTercerDigito) < 6 Or
+                            CDbl(ctrlStrTercerDigito) = 6 Or
+                            CDbl(ctrlStrTercerDigito) = 9) Then
                         MessageBox.Show(StringLookup.dc(-53327553), String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Return False
                     End If
@@ -150,7 +148,7 @@ Partial Public Class xBook
     ''' Applies the same required, numeric and length rules as ValidateCitizenRecord, but to a
     ''' 10-digit number checked as a whole by IsValidTenDigitCode.
     ''' </summary>
-    Private Shared Function ValidateTenDigitRecord(ByVal ctrl As Object, ByVal val2 As Object) As Boolean
+    Private Shared Function ValidateTenDigitRecord(ByVal ctrl As Object, ByVal sender As Object) As Boolean
         Try
             If CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
                 Dim strValor As String = CallByName(CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53327372)).ToString.Trim
@@ -239,7 +237,7 @@ Partial Public Class xBook
     ''' Only enforces presence: the value is required when valor2 matches, and its format is never
     ''' checked.
     ''' </summary>
-    Private Shared Function ValidateOptionalCode(ByVal ctrl As Object, ByVal val2 As Object) As Boolean
+    Private Shared Function ValidateOptionalCode(ByVal ctrl As Object, ByVal sender As Object) As Boolean
         Try
             If CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
                 Dim strValor As String = CallByName(CallByName(CallByName(ctrl, StringLookup.dc(-53291185), CallType.Get), StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53326005)).ToString.Trim
@@ -260,7 +258,7 @@ Partial Public Class xBook
     ''' Runs the lookup against stored records first, then the number range, then the date window.
     ''' The first failure returns, so later checks are not reached.
     ''' </summary>
-    Private Shared Function ValidateRecordDates(ByVal ctrl As Object, ByVal val2 As Object) As Boolean
+    Private Shared Function ValidateRecordDates(ByVal ctrl As Object, ByVal sender As Object) As Boolean
         Try
             Dim fecha As DateTime
             Dim dtDatos As DataTable

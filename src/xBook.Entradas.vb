@@ -17,27 +17,27 @@ Partial Public Class xBook
     ''' validation fails or an exception is caught. Callers should treat only False as a reason to
     ''' stop.
     ''' </summary>
-    Private Shared Function CalculateLineTotals(ByVal _FilaActual As Object, ByVal row As Object) As Boolean
+    Private Shared Function CalculateLineTotals(ByVal Book As Object, ByVal sender As Object) As Boolean
 
-        Dim _Fila As DataGridView
+        Dim _Grid As DataGridView
         Try
             Try
-                _Fila = row
+                _Grid = sender
             Catch ex As Exception
                 ' Input that cannot be cast to a grid is treated as nothing to recalculate, so the
                 ' caller is not blocked.
                 Return True
             End Try
 
-            If _Fila.CurrentRow.Cells(StringLookup.dc(-53281853)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53281853)).Value) AndAlso _Fila.CurrentRow.Cells(StringLookup.dc(-53281798)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53281798)).Value) Then
+            If _Grid.CurrentRow.Cells(StringLookup.dc(-53281853)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value) AndAlso _Grid.CurrentRow.Cells(StringLookup.dc(-53281798)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53281798)).Value) Then
 
                 ' The output unit is validated before any amount is touched, so a rejected unit
                 ' leaves the line and order totals unchanged.
-                If Inventarios_ValidaUnidadSalida(_FilaActual, row) = False Then
+                If Inventarios_ValidaUnidadSalida(Book, sender) = False Then
                     Return False
                 End If
 
-                Dim _UnidadSalida As String = CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim
+                Dim _UnidadSalida As String = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim
 
                 ' An empty or placeholder unit shows a notice but returns True, so the caller
                 ' carries on while this line stays unrecalculated.
@@ -57,14 +57,14 @@ Partial Public Class xBook
                 Dim _TotalOrden As Double = 0
                 Dim _iTotalGastosOrden As Double = 0
 
-                Dim _FleteDistribuido As String = CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322282)).ToString.Trim
+                Dim _FleteDistribuido As String = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322282)).ToString.Trim
 
                 Dim _TotalGastosOrden As Double = 0
 
                 ' An empty expense field leaves the order expense at 0 instead of failing the
                 ' conversion.
-                If String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270))) = False Then
-                    _TotalGastosOrden = CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270))
+                If String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270))) = False Then
+                    _TotalGastosOrden = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270))
                 End If
 
                 Dim _Cantidad As Double = 0
@@ -72,26 +72,26 @@ Partial Public Class xBook
                 Dim _TotalFOB As Double = 0
                 Dim _SeguroPorcentaje As Double = 0
 
-                If _Fila.CurrentRow.Cells(StringLookup.dc(-53281853)).ToString.Trim <> String.Empty AndAlso _Fila.CurrentRow.Cells(StringLookup.dc(-53282448)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53281853)).Value) AndAlso Not IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53282448)).Value) AndAlso _Fila.CurrentRow.Cells(StringLookup.dc(-53281798)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53281798)).Value) Then
+                If _Grid.CurrentRow.Cells(StringLookup.dc(-53281853)).ToString.Trim <> String.Empty AndAlso _Grid.CurrentRow.Cells(StringLookup.dc(-53282448)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value) AndAlso Not IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value) AndAlso _Grid.CurrentRow.Cells(StringLookup.dc(-53281798)).ToString.Trim <> String.Empty AndAlso Not IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53281798)).Value) Then
 
-                    If ValidateOutputRow(_FilaActual, row) = False Then
+                    If ValidateOutputRow(Book, sender) = False Then
                         Return False
                     End If
 
-                    _Cantidad = CDbl(_Fila.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
-                    _Costo = CDbl(_Fila.CurrentRow.Cells(StringLookup.dc(-53282448)).Value)
+                    _Cantidad = CDbl(_Grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
+                    _Costo = CDbl(_Grid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value)
 
-                    Dim _SeguroDistribuido As String = CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322723)).ToString.Trim
+                    Dim _SeguroDistribuido As String = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322723)).ToString.Trim
 
                     ' A missing or non-numeric insurance percentage counts as 0.
                     Try
-                        _SeguroPorcentaje = CDbl(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53328706)).ToString.Trim)
+                        _SeguroPorcentaje = CDbl(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53328706)).ToString.Trim)
                     Catch
                         _SeguroPorcentaje = 0
                     End Try
 
                     Try
-                        _Seguro = CDbl(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53328731)).ToString.Trim)
+                        _Seguro = CDbl(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53328731)).ToString.Trim)
                     Catch
                         _Seguro = 0
                     End Try
@@ -100,21 +100,21 @@ Partial Public Class xBook
                     ' decimals.
                     _TotalFOB = _Cantidad * _Costo
 
-                    _Fila.CurrentRow.Cells(StringLookup.dc(-53281622)).Value = System.Math.Round(_TotalFOB, 5)
+                    _Grid.CurrentRow.Cells(StringLookup.dc(-53281622)).Value = System.Math.Round(_TotalFOB, 5)
 
                     Dim _nTotalArancel As Double = 0
                     Dim _nTotalIVA As Double = 0
 
                     'Aranceles
                     '---------------------------------------------------------------
-                    If IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53282590)).Value) = False Then
-                        _nTotalArancel = _Fila.CurrentRow.Cells(StringLookup.dc(-53282590)).Value
+                    If IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53282590)).Value) = False Then
+                        _nTotalArancel = _Grid.CurrentRow.Cells(StringLookup.dc(-53282590)).Value
                     End If
 
                     'IVA
                     '---------------------------------------------------------------
-                    If IsDBNull(_Fila.CurrentRow.Cells(StringLookup.dc(-53281017)).Value) = False Then
-                        _nTotalIVA = _Fila.CurrentRow.Cells(StringLookup.dc(-53281017)).Value
+                    If IsDBNull(_Grid.CurrentRow.Cells(StringLookup.dc(-53281017)).Value) = False Then
+                        _nTotalIVA = _Grid.CurrentRow.Cells(StringLookup.dc(-53281017)).Value
                     End If
                     '---------------------------------------------------------------
 
@@ -123,8 +123,8 @@ Partial Public Class xBook
                     ' 10 gives 1.2.
                     _TotalIVAs = System.Math.Round(((_nTotalIVA / 100) * (_Cantidad * _Costo)), 5)
 
-                    _Fila.CurrentRow.Cells(StringLookup.dc(-53281672)).Value = _TotalAranceles
-                    _Fila.CurrentRow.Cells(StringLookup.dc(-53281653)).Value = _TotalIVAs
+                    _Grid.CurrentRow.Cells(StringLookup.dc(-53281672)).Value = _TotalAranceles
+                    _Grid.CurrentRow.Cells(StringLookup.dc(-53281653)).Value = _TotalIVAs
 
                     Dim _TotArancel As Double = 0
                     Dim _TotIva As Double = 0
@@ -132,7 +132,7 @@ Partial Public Class xBook
                     ' Order totals are rebuilt from every grid row, so the current line's values
                     ' must be written above before this loop runs. A cell that is empty or
                     ' non-numeric counts as 0 for that row only.
-                    For Each Fila As DataGridViewRow In _Fila.Rows
+                    For Each Fila As DataGridViewRow In _Grid.Rows
                         Dim _TotalLinea As Double
 
                         Try
@@ -173,7 +173,7 @@ Partial Public Class xBook
                         ' Insurance is a percentage of the order total less the distributed
                         ' expense. For example, (1000 - 50) * 2% gives 19.
                         _Seguro = (_TotalOrdenGeneral - _iTotalGastosOrden) * (_SeguroPorcentaje / 100)
-                        CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53328731), True)
+                        CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53328731), True)
                     End If
 
                     ' In the fixed mode the insurance stays the header amount read above.
@@ -182,30 +182,30 @@ Partial Public Class xBook
                     _TotalOrden = (_TotalOrdenGeneral + _Seguro) - _iTotalGastosOrden + _iOtros
 
                     ' Header values are written as text rounded to 5 decimals.
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322677), System.Math.Round(_TotalOrdenGeneral, 5).ToString)
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322649), System.Math.Round(_iTotalGastosOrden, 5).ToString)
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53328731), System.Math.Round(_Seguro, 5).ToString)
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322639), System.Math.Round(_TotalOrden, 5).ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322677), System.Math.Round(_TotalOrdenGeneral, 5).ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322649), System.Math.Round(_iTotalGastosOrden, 5).ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53328731), System.Math.Round(_Seguro, 5).ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322639), System.Math.Round(_TotalOrden, 5).ToString)
 
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53281002), System.Math.Round(_iOtros, 5).ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53281002), System.Math.Round(_iOtros, 5).ToString)
 
                     ' This reads back the order total written just above, so it must stay after
                     ' that write.
-                    Dim _TransporteFinal As Double = CDbl(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322639)))
+                    Dim _TransporteFinal As Double = CDbl(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322639)))
                     ' An empty header field counts as 0. IIf evaluates both branches, so each
                     ' field is read twice whether or not it is empty.
-                    Dim _iArancel As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322612))), 0, CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322612))))
-                    Dim _iIVA As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322607))), 0, CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322607))))
-                    Dim _iOtrosImpuestos As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322590))), 0, CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322590))))
-                    Dim _iFobTransportado As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322571))), 0, CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322571))))
-                    Dim _iDescuentoCompras As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322560))), 0, CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322560))))
+                    Dim _iArancel As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322612))), 0, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322612))))
+                    Dim _iIVA As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322607))), 0, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322607))))
+                    Dim _iOtrosImpuestos As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322590))), 0, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322590))))
+                    Dim _iFobTransportado As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322571))), 0, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322571))))
+                    Dim _iDescuentoCompras As Double = CDbl(IIf(String.IsNullOrEmpty(CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322560))), 0, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322560))))
 
                     ' The subtotal strips duty, tax, other taxes, transported FOB and purchase
                     ' discount from the order total. Unlike the other header values it is written
                     ' without rounding.
                     Dim _iSubtotal As Double = _TransporteFinal - _iArancel - _iIVA - _iOtrosImpuestos - _iFobTransportado - _iDescuentoCompras
 
-                    CallByName(CallByName(_FilaActual, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322529), _iSubtotal.ToString)
+                    CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53322529), _iSubtotal.ToString)
 
                 End If
 

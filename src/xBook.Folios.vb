@@ -278,15 +278,15 @@ Partial Public Class xBook
 
                 Dim strProducto As String = CStr(grid.CurrentRow.Cells(StringLookup.dc(-53335466)).Value)
                 Dim _IDAlmacen As String
-                Dim strAlmacen As String = CStr(grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
+                Dim strCantidad As String = CStr(grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
                 _IDAlmacen = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53335454)).ToString().Trim()
 
-                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''"), Replace(strAlmacen, "'", "''")), CType(CONFIG.SystemConnectionString, String))
+                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''"), Replace(strCantidad, "'", "''")), CType(CONFIG.SystemConnectionString, String))
 
                 If (stockTable IsNot Nothing) AndAlso (stockTable.Rows.Count > 0) Then
                     Dim _DataRow As DataRow = stockTable.Rows(0)
 
-                    grid.CurrentRow.Cells(StringLookup.dc(-53335681)).Value = Math.Round(_DataRow(StringLookup.dc(-53335669)) / strAlmacen, 5)
+                    grid.CurrentRow.Cells(StringLookup.dc(-53335681)).Value = Math.Round(_DataRow(StringLookup.dc(-53335669)) / strCantidad, 5)
                     Return True
 
                 End If

@@ -9,7 +9,7 @@ Partial Public Class xBook
     ''' Returns True when the current login may use the form's series. Otherwise, or on any error,
     ''' it shows a message and returns False.
     ''' </summary>
-    Private Shared Function CheckUserAuthorization(ByVal f As Object, ByVal c As Object) As Boolean
+    Private Shared Function CheckUserAuthorization(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
 
             ' A document without a series is not restricted by this check.
@@ -64,7 +64,7 @@ Partial Public Class xBook
     ''' Checks that a linked earlier document carries the same value as this one. Returns True
     ''' whenever there is nothing to compare.
     ''' </summary>
-    Private Shared Function ValidateDocumentSequence(ByVal f As Object, ByVal c As Object) As Boolean
+    Private Shared Function ValidateDocumentSequence(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             Dim docAnterior, docEnc As CLS_Book_Document
             Dim numDocto As Integer

@@ -163,7 +163,7 @@ Partial Public Class xBook
         Return False
     End Function
 
-    Private Shared Function ConfirmQuantityRange(ClientForm As Object, ClaveControl As Object) As Boolean
+    Private Shared Function ConfirmPriceRange(ClientForm As Object, ClaveControl As Object) As Boolean
 
         Dim lsCad As String
         Dim dblPrecio As Double

@@ -7,15 +7,15 @@ Partial Public Class xBook
 #Region "Campos Grid1"
 
     ''' <summary>
-    ''' Validates the material code on the current grid row. It returns True when object_ is not a
+    ''' Validates the material code on the current grid row. It returns True when sender is not a
     ''' grid or the code is blank. It returns False, and clears the code, when another row already
     ''' holds it. It also returns False when the material has no price row. Otherwise it fills in
     ''' the unit price and the available quantity.
     ''' </summary>
-    Private Shared Function ValidateItemCode(sender As Object, object_ As Object) As Boolean
+    Private Shared Function ValidateItemCode(Book As Object, sender As Object) As Boolean
         Dim OGrid As DataGridView
         Try
-            OGrid = CType(object_, DataGridView)
+            OGrid = CType(sender, DataGridView)
         Catch
             Return True
         End Try
@@ -139,11 +139,11 @@ Partial Public Class xBook
     ''' Same code and duplicate checks as ValidateItemCode. It also requires a positive table
     ''' quantity, and it sets the available quantity net of what is already used.
     ''' </summary>
-    Private Shared Function ValidateItemQuantity(sender As Object, object_ As Object) As Boolean
+    Private Shared Function ValidateItemQuantity(Book As Object, sender As Object) As Boolean
 
         Dim OGrid As DataGridView
         Try
-            OGrid = CType(object_, DataGridView)
+            OGrid = CType(sender, DataGridView)
         Catch
             Return True
         End Try
@@ -224,7 +224,7 @@ Partial Public Class xBook
     ''' Fills in the item's fields and unit price for the current book. It returns True when there
     ''' is no book key. It returns False on a missing header, a duplicate item or no price row.
     ''' </summary>
-    Private Shared Function ProcessDocumentItem(sender As Object, object_ As Object) As Boolean
+    Private Shared Function ProcessDocumentItem(Book As Object, sender As Object) As Boolean
         Dim ItemValue As String = String.Empty
         Dim Sql As String = String.Empty
         Dim IdPreco As String = String.Empty
@@ -237,7 +237,7 @@ Partial Public Class xBook
         Dim BookSubKey As String
 
         Try
-            OGrid = CType(object_, DataGridView)
+            OGrid = CType(sender, DataGridView)
         Catch
             Return True
         End Try
@@ -246,10 +246,10 @@ Partial Public Class xBook
             New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook(StringLookup.dc(-53281204)))
         oDocument.SetNumDocto(1)
 
-        ' These are late-bound property reads on sender outside any Try. If a member is missing,
+        ' These are late-bound property reads on Book outside any Try. If a member is missing,
         ' the exception goes to the caller. When the property returns Nothing, the check further
         ' down tells the user.
-        Dim BookKeyCheck As String = If(CallByName(sender, StringLookup.dc(-53283274), CallType.Get) Is Nothing, Nothing, CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get),
+        Dim BookKeyCheck As String = If(CallByName(Book, StringLookup.dc(-53283274), CallType.Get) Is Nothing, Nothing, CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get),
                                                 StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString().Trim())
 
         ' A blank or placeholder book key only shows a notice and returns True, so the edit is not
@@ -269,10 +269,10 @@ Partial Public Class xBook
                     Catch
                     End Try
 
-                    If CallByName(sender, StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
-                        BookKey = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get),
+                    If CallByName(Book, StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
+                        BookKey = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get),
                                              StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString().Trim()
-                        BookSubKey = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get),
+                        BookSubKey = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get),
                                                 StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322898)).ToString().Trim()
                         ' An empty sub key is replaced by the same placeholder value that is
                         ' checked for the book key above.
@@ -333,11 +333,11 @@ Partial Public Class xBook
                             If CType(Row2("Quant"), Double) > 0 Then
                                 OGrid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value =
                                     Math.Round(CType(Row2("Unitario"), Double) / CType(Row2("Quant"), Double), 5)
-                                CalculateLineTotals(sender, object_)
+                                CalculateLineTotals(Book, sender)
                             Else
                                 OGrid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value =
                                     Math.Round(CType(Row2("Unitario"), Double), 5)
-                                CalculateLineTotals(sender, object_)
+                                CalculateLineTotals(Book, sender)
                             End If
                         Else
                             Return False
@@ -347,7 +347,7 @@ Partial Public Class xBook
                         Return True
                     End If
 
-                    ' Reached when sender's property returns Nothing. The function then ends
+                    ' Reached when Book's property returns Nothing. The function then ends
                     ' without a Return, which gives False.
                     MessageBox.Show(String.Format(StringLookup.dc(-53330557), StringLookup.dc(-53321957)))
                 End If

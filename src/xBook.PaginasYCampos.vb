@@ -191,7 +191,7 @@ Partial Public Class xBook
     ''' <remarks></remarks>
     Public Shared Function DuracionEvento(ByVal Book As Object, ByVal sender As Object) As Boolean
 
-        Dim __dato As Object
+        Dim nombre As Object
         Dim dateOne As DateTime
         Dim dateTwo As DateTime
         Dim campo As Object = Nothing
@@ -211,22 +211,22 @@ Partial Public Class xBook
                         ' deeper subclass is skipped.
                         If control.GetType.BaseType.Name.ToString.Trim = "ControlTag" Then
 
-                            __dato = control.Tag.Config.Properties.PositiveNames
+                            nombre = control.Tag.Config.Properties.PositiveNames
 
                             ' If several controls share a name, the last one found wins.
-                            If __dato = "DateOne" Then
+                            If nombre = "DateOne" Then
                                 Try
                                     dateOne = CType(control.Control, DateTimePicker).Value
                                 Catch ex As Exception
                                     MessageBox.Show("Ocurrio un error, " + ex.Message)
                                 End Try
-                            ElseIf __dato = "DateTwo" Then
+                            ElseIf nombre = "DateTwo" Then
                                 Try
                                     dateTwo = CType(control.Control, DateTimePicker).Value
                                 Catch ex As Exception
                                     MessageBox.Show("Ocurrio un error, " + ex.Message)
                                 End Try
-                            ElseIf __dato = "Resultado" Then
+                            ElseIf nombre = "Resultado" Then
                                 Try
                                     campo = control
                                 Catch ex As Exception

@@ -3,14 +3,14 @@ Imports LORVAVEX.PROCNASA.DataAccess.SqlHelper
 
 Partial Public Class xBook
 
-    Private Shared Function ConfigureControlAccess(ByVal CurrentDataGridViewRow As Object, ByVal DataGridView1 As Object) As Boolean
+    Private Shared Function ConfigureControlAccess(ByVal Book As Object, ByVal sender As Object) As Boolean
         Dim datosCorrectos As Boolean
         Try
             Dim tipoDoc As String
             Dim dtDoc As DataTable
             Dim folio As String = String.Empty
-            If CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
-                folio = CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325569)).ToString().Trim()
+            If CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
+                folio = CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325569)).ToString().Trim()
             End If
             If Not String.IsNullOrEmpty(folio) Then
 
@@ -38,33 +38,33 @@ Partial Public Class xBook
                             End If
                             Select Case tipoDoc
                                 Case StringLookup.dc(-53282342)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), True)
                                 Case StringLookup.dc(-53218706)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), False)
                                 Case StringLookup.dc(-53285265)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), True)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), False)
-                                    CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342515), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53342503), True)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218698), CallType.Method, StringLookup.dc(-53218659), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342515), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53342503), False)
+                                    CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53218659), True)
                             End Select
                         End If
 
                         Dim tipoDocPagos As String = String.Empty
                         tipoDocPagos = dtDoc.Rows(0).Item(StringLookup.dc(-53323898)).ToString().Trim()
                         If tipoDocPagos = StringLookup.dc(-53323881) Or tipoDocPagos = StringLookup.dc(-53323873) Or tipoDocPagos = StringLookup.dc(-53323865) Then
-                            CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53324249), StringLookup.dc(-53323857))
+                            CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53324249), StringLookup.dc(-53323857))
                         End If
                     End If
                 End If
@@ -74,25 +74,25 @@ Partial Public Class xBook
         End Try
         Return datosCorrectos
     End Function
-    Private Shared Sub RunControlAction(ByVal CurrentDataGridViewRow As Object, ByVal DataGridView1 As Object)
+    Private Shared Sub RunControlAction(ByVal Book As Object, ByVal sender As Object)
         Try
-            If CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
-                CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218612), CallType.Method)
+            If CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
+                CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53218612), CallType.Method)
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format(StringLookup.dc(-53218591), ex.Message))
         End Try
 
     End Sub
-    Private Shared Function FetchReferenceValue(ByVal CurrentDataGridViewRow As Object, ByVal DataGridView1 As Object) As Boolean
+    Private Shared Function FetchReferenceValue(ByVal Book As Object, ByVal sender As Object) As Boolean
         Dim fa_claves_presupuestales As String
         Try
             fa_claves_presupuestales = String.Empty
-            If CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
-                fa_claves_presupuestales = CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53219057), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53219033)).ToString().Trim()
+            If CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
+                fa_claves_presupuestales = CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53219057), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53219033)).ToString().Trim()
             End If
             If Not String.IsNullOrEmpty(fa_claves_presupuestales) Then
-                CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53219057), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53219022), fa_claves_presupuestales)
+                CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53219057), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53219022), fa_claves_presupuestales)
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format(StringLookup.dc(-53219007), ex.Message))
@@ -100,7 +100,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function OpenInvoicePayments(ByVal CurrentDataGridViewRow As Object, ByVal DataGridView1 As Object) As Boolean
+    Private Shared Function OpenInvoicePayments(ByVal Book As Object, ByVal sender As Object) As Boolean
         Try
 
             Dim folio As String = ""
@@ -110,9 +110,9 @@ Partial Public Class xBook
             Dim tipoDocPagos As String
             Dim fecha_actual As Date = Now
 
-            If CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
-                folio = CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325569)).ToString().Trim()
-                cliente = CallByName(CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53342515)).ToString().Trim()
+            If CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get) IsNot Nothing Then
+                folio = CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325569)).ToString().Trim()
+                cliente = CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53342515)).ToString().Trim()
             End If
             If Not String.IsNullOrEmpty(folio) And Not String.IsNullOrEmpty(cliente) Then
 
@@ -163,7 +163,7 @@ Partial Public Class xBook
 
     End Function
 
-    Private Shared Function UpdateGridRowValues(ByVal CurrentDataGridViewRow As Object, ByVal DataGridView1 As Object) As Boolean
+    Private Shared Function UpdateGridRowValues(ByVal Book As Object, ByVal sender As Object) As Boolean
         Try
 
             Dim folio As String
@@ -177,13 +177,13 @@ Partial Public Class xBook
             Dim costo_mh_nvl As Double
             costo_mh_nvl = 0
 
-            If CallByName(CurrentDataGridViewRow, StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
+            If CallByName(Book, StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then
                 Try
-                    tbl_ma_doc_mat = CType(DataGridView1, Windows.Forms.DataGridView)
+                    tbl_ma_doc_mat = CType(sender, Windows.Forms.DataGridView)
                 Catch ex As Exception
                     MessageBox.Show(String.Format(StringLookup.dc(-53219261), ex.Message))
                 End Try
-                folio = CallByName(CallByName(CurrentDataGridViewRow, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53219232)).ToString().Trim()
+                folio = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53219232)).ToString().Trim()
                 If Convert.ToString(tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219201)).Value).Trim() <> String.Empty Then
                     cla_prod = tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219201)).Value.ToString().Trim()
                 End If

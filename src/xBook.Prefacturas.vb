@@ -200,14 +200,14 @@ Partial Public Class xBook
     End Function
 
     Private Shared Function LoadDocumentDetailGrid(ByVal Book As Object, ByVal Sender As Object) As Boolean
-        Dim Excel As System.Windows.Forms.DataGridView
+        Dim Grid As System.Windows.Forms.DataGridView
         Dim Datos As DataTable
         Dim Docto As CoreFoundation.eBook.BusinessLayer.CLS_Book_Document
         Dim ContDetalle As CoreFoundation.eBook.BusinessLayer.CLS_Book_Document
         Dim Detalle As DataRow
         Dim NumEstimaOrigen As String
         Dim DtContDetalle As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset
-        Excel = Book.MyDataGrid
+        Grid = Book.MyDataGrid
         Try
 
             ' Document 1 of the ESTCC book is loaded only to read its TipoSub, which filters the
@@ -229,7 +229,7 @@ Partial Public Class xBook
                     ' grid is touched.
                     ContDetalle.SetNumDocto(CInt(HeaderEstima.HeaderTable.Rows(0).Item("NumDoc")))
 
-                    Datos = Excel.DataSource
+                    Datos = Grid.DataSource
                     ' se borra el grid anterior
                     Dim drDet() As DataRow = Datos.Select(String.Empty, String.Empty, DataViewRowState.CurrentRows)
                     If Not drDet Is Nothing AndAlso drDet.Length > 0 Then

@@ -49,23 +49,23 @@ Partial Public Class xBook
     Private Shared Function SaveFormRecord(ByVal frm As Object, ByVal frmFilter As Object) As Boolean
         Dim Control As Object
         Dim xrDatos As DataRow
-        Dim oCamArg As Object
+        Dim controlName As Object
 
         Dim strVectorValueStartDate As String = String.Empty
         Dim strVectorValueStartTime As String = String.Empty
         Dim strStartFechaInicio As String = String.Empty
         Dim strEndFechaFin As String = String.Empty
-        Dim dsDatosResult2 As DataTable
+        Dim dsConfig As DataTable
         Dim dsDatos As DataTable
         Try
 
             ' Without a connection string, the user is warned and the function returns True.
             If Not gConfig Is Nothing AndAlso gConfig.SystemConnectionString <> String.Empty Then
 
-                dsDatosResult2 = SqlHelper.ExecuteDatatable("SELECT [IdConfig] FROM [Book.tBookConfig] WHERE [Active]=1 AND [InformationSource]='CARSIUI'", gConfig.SystemConnectionString)
+                dsConfig = SqlHelper.ExecuteDatatable("SELECT [IdConfig] FROM [Book.tBookConfig] WHERE [Active]=1 AND [InformationSource]='CARSIUI'", gConfig.SystemConnectionString)
                 ' Only the first active CARSIUI configuration row is used.
-                If (Not dsDatosResult2 Is Nothing) AndAlso (dsDatosResult2.Rows.Count > 0) AndAlso (dsDatosResult2.Rows(0).Item("IdConfig").ToString.Trim <> String.Empty) Then
-                    dsDatos = SqlHelper.ExecuteDatatable("SELECT * FROM [Book.tBookVariableParameter] WHERE [IdConfig]=" & dsDatosResult2.Rows(0).Item("IdConfig").ToString.Trim & " ORDER BY [idBookVariableParameter]", gConfig.SystemConnectionString)
+                If (Not dsConfig Is Nothing) AndAlso (dsConfig.Rows.Count > 0) AndAlso (dsConfig.Rows(0).Item("IdConfig").ToString.Trim <> String.Empty) Then
+                    dsDatos = SqlHelper.ExecuteDatatable("SELECT * FROM [Book.tBookVariableParameter] WHERE [IdConfig]=" & dsConfig.Rows(0).Item("IdConfig").ToString.Trim & " ORDER BY [idBookVariableParameter]", gConfig.SystemConnectionString)
 
                     If (Not dsDatos Is Nothing) AndAlso (dsDatos.Rows.Count > 0) Then
                         ' Only the first parameter row, the one with the lowest id, maps control
@@ -76,11 +76,11 @@ Partial Public Class xBook
                                 ' Only controls whose Tag is a String equal to one of these four
                                 ' values are read.
                                 If (Not (CType(Control, Control).Tag Is Nothing)) AndAlso (GetType(String).Equals(CType(Control, Control).Tag.GetType)) AndAlso (CType(Control, Control).Tag = "FORTYPENAS" OrElse CType(Control, Control).Tag = "FORIDTBVARIABLEUI" OrElse CType(Control, Control).Tag = "FORSTARTDATE" OrElse CType(Control, Control).Tag = "FORtxtValueStartOldDate") Then
-                                    oCamArg = Control.Name.Trim.ToUpper
+                                    controlName = Control.Name.Trim.ToUpper
 
                                     ' Control names are compared trimmed and upper-cased against
                                     ' the column values of that row.
-                                    If (oCamArg = xrDatos.Item("BSO_TYPEPARAMETER").ToString.Trim.ToUpper) Then
+                                    If (controlName = xrDatos.Item("BSO_TYPEPARAMETER").ToString.Trim.ToUpper) Then
                                         Try
                                             ' A control that is not a DateTimePicker throws here.
                                             ' The empty catch leaves the value empty, so the check
@@ -88,12 +88,12 @@ Partial Public Class xBook
                                             strVectorValueStartDate = CType(Control, DateTimePicker).Value.ToString("yyyy-MM-dd")
                                         Catch
                                         End Try
-                                    ElseIf (oCamArg = xrDatos.Item("BSO_IDTBVARIABLEUI").ToString.Trim.ToUpper) Then
+                                    ElseIf (controlName = xrDatos.Item("BSO_IDTBVARIABLEUI").ToString.Trim.ToUpper) Then
                                         Try
                                             strVectorValueStartTime = CType(Control, TextBox).Text
                                         Catch
                                         End Try
-                                    ElseIf (oCamArg = xrDatos.Item("BSO_VALUESTARTDATE").ToString.Trim.ToUpper) Then
+                                    ElseIf (controlName = xrDatos.Item("BSO_VALUESTARTDATE").ToString.Trim.ToUpper) Then
                                         Try
                                             ' Adding one second before dropping the time changes
                                             ' the date only when the picker reads 23:59:59, which
@@ -101,7 +101,7 @@ Partial Public Class xBook
                                             strStartFechaInicio = DateAdd(DateInterval.Second, 1.0, CType(Control, DateTimePicker).Value).ToString("yyyy-MM-dd")
                                         Catch
                                         End Try
-                                    ElseIf (oCamArg = xrDatos.Item("BSO_VALUEENDDATE").ToString.Trim.ToUpper) Then
+                                    ElseIf (controlName = xrDatos.Item("BSO_VALUEENDDATE").ToString.Trim.ToUpper) Then
                                         Try
                                             strEndFechaFin = CType(Control, DateTimePicker).Value.ToString("yyyy-MM-dd")
                                         Catch
@@ -116,14 +116,14 @@ Partial Public Class xBook
                         If strVectorValueStartDate.Trim <> String.Empty AndAlso strVectorValueStartTime.Trim <> String.Empty AndAlso strStartFechaInicio.Trim <> String.Empty AndAlso strEndFechaFin.Trim <> String.Empty Then
                             ' This confirms the parameter row's IdConfig still belongs to an
                             ' active CARSIUI configuration.
-                            Dim dsDatosResult3 As DataTable = SqlHelper.ExecuteDatatable("SELECT [IdConfig] FROM [Book.tBookConfig] WHERE [Active]=1 AND [IdConfig]=" & xrDatos.Item("IdConfig") & " AND [InformationSource]='CARSIUI'", gConfig.SystemConnectionString)
-                            If (Not dsDatosResult3 Is Nothing) AndAlso (dsDatosResult3.Rows.Count > 0) AndAlso (dsDatosResult3.Rows(0).Item("IdConfig").ToString.Trim <> String.Empty) Then
+                            Dim dsConfigActiva As DataTable = SqlHelper.ExecuteDatatable("SELECT [IdConfig] FROM [Book.tBookConfig] WHERE [Active]=1 AND [IdConfig]=" & xrDatos.Item("IdConfig") & " AND [InformationSource]='CARSIUI'", gConfig.SystemConnectionString)
+                            If (Not dsConfigActiva Is Nothing) AndAlso (dsConfigActiva.Rows.Count > 0) AndAlso (dsConfigActiva.Rows(0).Item("IdConfig").ToString.Trim <> String.Empty) Then
                                 ' Column names come from the first parameter row. A record matches
                                 ' when its start or end column falls inside the entered range. The
                                 ' BSO_VALUE01 filter is added only when the combo holds a positive
                                 ' integer.
-                                Dim dsDatosResult As DataTable = SqlHelper.ExecuteDatatable(
-                                    "SELECT * FROM [Book.tBookVariableParameter] WHERE [IdConfig]=" & dsDatosResult3.Rows(0).Item("IdConfig").ToString.Trim &
+                                Dim dsSolapados As DataTable = SqlHelper.ExecuteDatatable(
+                                    "SELECT * FROM [Book.tBookVariableParameter] WHERE [IdConfig]=" & dsConfigActiva.Rows(0).Item("IdConfig").ToString.Trim &
                                     " AND [" & xrDatos.Item("BSO_VALUE02").ToString.Trim & "]='" & strVectorValueStartTime.Replace("'", "''") &
                                     "' AND [" & xrDatos.Item("BSO_TYPEPARAMETER").ToString.Trim & "]='" & strVectorValueStartDate &
                                     "' AND (([" & xrDatos.Item("BSO_VALUE03").ToString.Trim & "] BETWEEN '" & strStartFechaInicio & "' AND '" & strEndFechaFin &
@@ -132,7 +132,7 @@ Partial Public Class xBook
                                     " AND [Active]=1",
                                     gConfig.SystemConnectionString
                                 )
-                                If (Not dsDatosResult Is Nothing) AndAlso (dsDatosResult.Rows.Count > 0) Then
+                                If (Not dsSolapados Is Nothing) AndAlso (dsSolapados.Rows.Count > 0) Then
                                     MessageBox.Show("DATOS GUARDADOS CORRECTAMENTE", "VACIADO AL VECTOR DE LA INFORMACIÓN", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     For Each Control In frm.Controls
                                         ' A control tagged FORTYPENAS whose name matches
@@ -165,7 +165,7 @@ Partial Public Class xBook
 
     Private Shared Function CheckDuplicateRecord(ByVal frm As Object, ByVal frmFilter As Object) As Boolean
         ' The result starts True and stays True on errors, so only a found record returns False.
-        Dim dr As Boolean = True
+        Dim result As Boolean = True
         Try
 
             ' The lookup runs only when the filter combo has a value and the old-date text is
@@ -183,14 +183,14 @@ Partial Public Class xBook
                 If (Not dsDatos Is Nothing) AndAlso (dsDatos.Rows.Count > 0) Then
                     MessageBox.Show("El tipo de fecha de inicio ya existe", "VACIADO AL VECTOR DE LA INFORMACIÓN", MessageBoxButtons.OK,
                                     MessageBoxIcon.Asterisk)
-                    dr = False
+                    result = False
                 End If
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format("Error: {0}", ex.Message))
         End Try
 
-        Return dr
+        Return result
     End Function
 
 

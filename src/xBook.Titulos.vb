@@ -9,7 +9,7 @@ Partial Public Class xBook
 
 #Region "Calculate"
 
-    Private Shared Function SyncAmountFromDatabase(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function SyncAmountFromDatabase(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             Dim ct_base As String = String.Empty
             Dim ds As DataTable
@@ -51,7 +51,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function SetFieldFromDatabase(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function SetFieldFromDatabase(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             Dim ct_base As String = String.Empty
             Dim ct_short_name As String = String.Empty
@@ -77,7 +77,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function NormalizeAndSetValues(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function NormalizeAndSetValues(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             Dim update_title As String
             Dim title_name As String
@@ -99,16 +99,16 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function SetAgeInYears(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function SetAgeInYears(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
-            Dim pout As Integer
-            Dim datexx As DateTime
+            Dim years As Integer
+            Dim corrective_date As DateTime
 
             If Not f.Entity.CurrentRecord Is Nothing Then
-                datexx = f.Entity.CurrentRecord.Item("corrective_date")
+                corrective_date = f.Entity.CurrentRecord.Item("corrective_date")
 
-                pout = CInt(Fix(DateDiff("m", datexx, Date.Now) / 12))
-                f.Entity.CurrentRecord.SetValue("corrective_years", pout)
+                years = CInt(Fix(DateDiff("m", corrective_date, Date.Now) / 12))
+                f.Entity.CurrentRecord.SetValue("corrective_years", years)
             End If
 
         Catch ex As Exception
@@ -116,7 +116,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function LoadXmlSettingValue(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function LoadXmlSettingValue(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             Dim doc_idx As String = f.CurrentRecord.Item("doc_idx").ToString.Trim()
 
@@ -138,7 +138,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function LaunchExternalTool(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function LaunchExternalTool(ByVal f As Object, ByVal sender As Object) As Boolean
         Try
             If Not f.CurrentRecord Is Nothing Then
                 Dim strdocument As String = f.CurrentRecord.Item("document_path").ToString.Trim()
@@ -156,7 +156,7 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Function LoadBalanceFromCode(ByVal f As Object, ByVal value As Object) As Boolean
+    Private Shared Function LoadBalanceFromCode(ByVal f As Object, ByVal sender As Object) As Boolean
 
         Try
             Dim consult As String

@@ -16,12 +16,12 @@ Partial Public Class xBook
 
             Dim cbookinfo As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo
             Dim dt, dta As DataTable
-            Dim uhlo As Integer
+            Dim formNumber As Integer
             Try
-                uhlo = Convert.ToInt32(CallByName(CallByName(CallByName(sender, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
+                formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(sender, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
             Catch
                 ' 0 is used when the property chain fails or its value does not convert to Int32.
-                uhlo = 0
+                formNumber = 0
             End Try
             Try
                 ' Blank, "-", "**" and "VOID-" IDs pass without a database check. Because Or
@@ -61,9 +61,9 @@ Partial Public Class xBook
             dta = New DataTable
             dta = SqlHelper.ExecuteDatatable(sqla, CONFIG.SystemConnectionString)
             If dta.Rows.Count > 0 Then
-                ' Only the first active row is compared. Since uhlo falls back to 0, any stored
+                ' Only the first active row is compared. Since formNumber falls back to 0, any stored
                 ' series number other than 0 is rejected when the property chain cannot be read.
-                If Not uhlo = Convert.ToInt32(dta.Rows(0)("SERIESNO").ToString) Then
+                If Not formNumber = Convert.ToInt32(dta.Rows(0)("SERIESNO").ToString) Then
                     MessageBox.Show(String.Format("Transaction Already input with different sequence From Transno's Last Number :{0} ", dta.Rows(0)("SERIESNO").ToString))
                     Return False
                 End If
@@ -102,11 +102,11 @@ Partial Public Class xBook
                 gridview.CurrentRow.Cells("TRND_SERIESNO").Value = trnd_Transid.Substring(1)
             End If
             Dim trnd_Transid1 As String = CStr(gridview.CurrentRow.Cells("TRND_SERIESNO").Value)
-            Dim uhlo As Integer
+            Dim formNumber As Integer
             Try
-                uhlo = Convert.ToInt32(CallByName(CallByName(CallByName(sender, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
+                formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(sender, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
             Catch
-                uhlo = 0
+                formNumber = 0
             End Try
             ' A single non-digit character such as "-" leaves the series number empty, so the row
             ' passes without a database check.
@@ -131,7 +131,7 @@ Partial Public Class xBook
             dt2 = New DataTable
             dt2 = SqlHelper.ExecuteDatatable(sql2, CONFIG.SystemConnectionString)
             If dt2.Rows.Count > 0 Then
-                If Not uhlo = Convert.ToInt32(dt2.Rows(0)("SERIESNO").ToString) Then
+                If Not formNumber = Convert.ToInt32(dt2.Rows(0)("SERIESNO").ToString) Then
                     MessageBox.Show(String.Format(StringLookup.dc(-53342020), dt2.Rows(0)("SERIESNO").ToString))
                     Return False
                 End If

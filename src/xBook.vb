@@ -12,9 +12,9 @@ Partial Public Class xBook
         ' One variable is reused for every row. It must be reassigned with NewRow before each
         ' set of cell writes, or the writes would go to a row already in the table.
         Dim dr As DataRow
-        ' sb and dr_err start as Nothing. dr_err stays Nothing unless the whole Try completes.
+        ' sb and result start as Nothing. result stays Nothing unless the whole Try completes.
         Dim sb As StringBuilder = Nothing
-        Dim dr_err As DataTable = Nothing
+        Dim result As DataTable = Nothing
 
         Try
             ' Columns.Add with only a name creates a String column, so the integers assigned
@@ -537,17 +537,17 @@ Partial Public Class xBook
             dt.Rows.Add(dr)
 
 
-            dr_err = dt
+            result = dt
         Catch ex As Exception
             ' The exception is not rethrown. The user gets a modal error box showing the
             ' failing method's name and the message, and the caller sees only the Nothing
             ' return. The partly built dt is simply dropped.
             MessageBox.Show(StringLookup.GetString(-53311757) & ex.TargetSite.Name & StringLookup.GetString(-53312210) & ex.Message, StringLookup.GetString(-53300406), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
-        ' Returns Nothing whenever any step inside the Try throws, because dr_err is set only
+        ' Returns Nothing whenever any step inside the Try throws, because result is set only
         ' after the last row has been added. Callers never get a partly filled table, so they
         ' must check for Nothing before reading rows.
-        Return dr_err
+        Return result
 
     End Function
 

@@ -23,7 +23,7 @@ Partial Public Class xBook
                 ' those signatures in step with these calls.
                 Return ShowInfoMessage()
             Case StringLookup.dc(-53299893)
-                Return IsLessThanFive(sender)
+                Return ValidateAssetStatus(sender)
             Case StringLookup.dc(-53299867)
                 Return ValidateRegexField(sender)
             Case StringLookup.dc(-53299855)
