@@ -31,7 +31,7 @@ Partial Public Class xBook
             Return True
         End Try
 
-        Dim vobj As New BusinessLayer.CLS_Book_Document(CType(New CLS_Book, CLS_Book).GetBook(StringLookup.GetString(-53281204)))
+        Dim vobj As New BusinessLayer.CLS_Book_Document(New CLS_Book().GetBook(StringLookup.GetString(-53281204)))
         vobj.SetNumDocto(1) 'para obtener solo una hoja
         ' Without an edit entity row the check below, after the container code, tells the user.
         Dim vss As String = If(linea.EditEntityRow Is Nothing, Nothing, linea.EditEntityRow.Item("ssol_ntipos").ToString.Trim)

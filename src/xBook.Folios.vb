@@ -28,8 +28,8 @@ Partial Public Class xBook
             recordNumber = Integer.Parse(recordId.ToString)
         End If
         If recordNumber = 0 Then
-            If CType(currentUser, String) <> StringLookup.dc(-53282342) Then
-                If MsgBox(String.Format(StringLookup.dc(-53338017), New Object() {}), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            If currentUser <> StringLookup.dc(-53282342) Then
+                If MsgBox(String.Format(StringLookup.dc(-53338017)), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     If CType(gUsuario, CLS_ELEMENTO).Nivel <> 1 Then 'Solo para Usuarios (no adm)
                         allowed = CanOverrideLimit(ClientForm)
                     Else
@@ -42,10 +42,10 @@ Partial Public Class xBook
                 allowed = True
             End If
         Else
-            owners = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53337925), recordId), CType(CONFIG.SystemConnectionString, String))
+            owners = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53337925), recordId), CONFIG.SystemConnectionString)
             If owners IsNot Nothing AndAlso owners.Rows.Count > 0 Then
-                If Not IsDBNull(owners.Rows(0).Item(0)) AndAlso owners.Rows(0).Item(0).ToString() <> CType(currentUser, String) Then
-                    If MsgBox(String.Format(StringLookup.dc(-53338017), New Object() {}), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                If Not IsDBNull(owners.Rows(0).Item(0)) AndAlso owners.Rows(0).Item(0).ToString() <> currentUser Then
+                    If MsgBox(String.Format(StringLookup.dc(-53338017)), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                         If CType(gUsuario, CLS_ELEMENTO).Nivel <> 1 Then 'Solo para Usuarios (no adm)
                             allowed = CanOverrideLimit(ClientForm)
                         Else
@@ -81,11 +81,11 @@ Partial Public Class xBook
 
             Dim lastNumber As Integer = CType(IIf(bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281179)).ToString().Trim() = String.Empty, 0, bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281179)).ToString), Integer)
             If nextNumber = bookDocument.dtEnc.Rows(0).Item(StringLookup.dc(-53281162)) Or nextNumber = lastNumber Then
-                documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336285), formatId.Replace("'", "''"), series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+                documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336285), formatId.Replace("'", "''"), series.Replace("'", "''")), CONFIG.SystemConnectionString))
                 If documentCount = 0 Then
                     result = True
                 Else
-                    documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336160), formatId.Replace("'", "''"), series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+                    documentCount = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336160), formatId.Replace("'", "''"), series.Replace("'", "''")), CONFIG.SystemConnectionString))
                     Dim formNumber As Integer
                     If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                         formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
@@ -124,18 +124,18 @@ Partial Public Class xBook
             formatId = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53291879)).ToString().Trim()
 
             'Obtiene primer EBOOK para libro
-            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53282334), CType(CONFIG.SystemConnectionString, String))
+            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53282334), CONFIG.SystemConnectionString)
             If books IsNot Nothing AndAlso books.Rows.Count > 0 Then
                 If books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim() <> String.Empty Then
                     ebookDatabase = books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim
                 End If
             End If
-            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336397), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336397), ebookDatabase, formatId.Replace("'", "''")), CONFIG.SystemConnectionString))
 
             If documentNumber = 0 Then
                 result = True
             Else
-                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336812), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336812), ebookDatabase, formatId.Replace("'", "''")), CONFIG.SystemConnectionString))
                 If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                     formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
                 End If
@@ -169,13 +169,13 @@ Partial Public Class xBook
             ' Formato
             Dim formatId As String = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53285002)).ToString().Trim()
             'Obtiene primer EBOOK para libro
-            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53282334), CType(CONFIG.SystemConnectionString, String))
+            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53282334), CONFIG.SystemConnectionString)
             If books IsNot Nothing AndAlso books.Rows.Count > 0 Then
                 If books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim() <> String.Empty Then
                     ebookDatabase = books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim
                 End If
             End If
-            If CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336620), ebookDatabase, formatId.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String))) = 0 Then
+            If CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53336620), ebookDatabase, formatId.Replace("'", "''")), CONFIG.SystemConnectionString)) = 0 Then
                 result = True
             Else
                 CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282419), CallType.Method, StringLookup.dc(-53285002), True)
@@ -231,18 +231,18 @@ Partial Public Class xBook
         Dim formNumber As Integer
         Try
             ebookDatabase = String.Empty
-            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53336962), CType(CONFIG.SystemConnectionString, String))
+            books = SqlHelper.ExecuteDatatable(StringLookup.dc(-53336962), CONFIG.SystemConnectionString)
             If books IsNot Nothing AndAlso books.Rows.Count > 0 Then
                 If books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim <> String.Empty Then
                     ebookDatabase = books.Rows(0).Item(StringLookup.dc(-53282644)).ToString().Trim
                 End If
             End If
             series = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53335256)).ToString().Trim()
-            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335225), ebookDatabase, series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+            documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335225), ebookDatabase, series.Replace("'", "''")), CONFIG.SystemConnectionString))
             If documentNumber = 0 Then
                 result = True
             Else
-                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335156), ebookDatabase, series.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String)))
+                documentNumber = CInt(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53335156), ebookDatabase, series.Replace("'", "''")), CONFIG.SystemConnectionString))
                 If CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
                     formNumber = Convert.ToInt32(CallByName(CallByName(CallByName(ClientForm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
                 End If
@@ -281,7 +281,7 @@ Partial Public Class xBook
                 Dim strCantidad As String = CStr(grid.CurrentRow.Cells(StringLookup.dc(-53281853)).Value)
                 _IDAlmacen = CallByName(CallByName(ClientForm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53335454)).ToString().Trim()
 
-                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''"), Replace(strCantidad, "'", "''")), CType(CONFIG.SystemConnectionString, String))
+                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335426), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''"), Replace(strCantidad, "'", "''")), CONFIG.SystemConnectionString)
 
                 If (stockTable IsNot Nothing) AndAlso (stockTable.Rows.Count > 0) Then
                     Dim _DataRow As DataRow = stockTable.Rows(0)
@@ -292,7 +292,7 @@ Partial Public Class xBook
                 End If
 
                 'Busco en todos los almacenes
-                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335656), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''")), CType(CONFIG.SystemConnectionString, String))
+                stockTable = SqlHelper.ExecuteDatatable(String.Format(StringLookup.dc(-53335656), _IDAlmacen.Replace("'", "''"), strProducto.Replace("'", "''")), CONFIG.SystemConnectionString)
 
                 If (stockTable IsNot Nothing) AndAlso (stockTable.Rows.Count > 0) Then
 

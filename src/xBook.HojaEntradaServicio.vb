@@ -99,7 +99,7 @@ Partial Public Class xBook
                                     ' Single quotes are doubled so the number stays inside the
                                     ' string literal. A query that returns no row gives
                                     ' CInt(Nothing) = 0, which skips the purchase-order check.
-                                    docId = CInt(SqlHelper.ExecuteScalar(String.Format("sp_eBook_DOC1_sRecCE '{0}'", eb_numdoc.ToString.Replace("'", "''")), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString))
+                                    docId = CInt(SqlHelper.ExecuteScalar(String.Format("sp_eBook_DOC1_sRecCE '{0}'", eb_numdoc.Replace("'", "''")), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString))
                                     If docId > 0 Then
                                         If CInt(SqlHelper.ExecuteScalar(String.Format("sp_eBook_DOC1_sPO '{0}'", eb_numdoc.Replace("'", "''")), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)) > 0 Then
                                             MsgBox("Este contrato de Hoja de entrada de servicio, ya fue cancelado por una OC")

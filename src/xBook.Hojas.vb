@@ -71,7 +71,7 @@ Partial Public Class xBook
                     n_Decimal = Mid(Format(numero, "000000000.00"), (n_Len - 2))
                     ' The whole part is 1234.56 - 0.56 = 1234, spelled by Num2Text. Mid(".56", 2)
                     ' gives "56", so the text ends "pesos 56/100 M.N.".
-                    numeroALetras = CLS_Numeric.Num2Text(CLng(CDbl(numero) - CDbl(n_Decimal))) + " pesos " + CType(Mid(n_Decimal, Len(n_Decimal) - 1), String) + "/100 M.N."
+                    numeroALetras = CLS_Numeric.Num2Text(CLng(CDbl(numero) - CDbl(n_Decimal))) + " pesos " + Mid(n_Decimal, Len(n_Decimal) - 1) + "/100 M.N."
                     If numeroALetras.Trim <> String.Empty Then
                         Book.ActiveSheet.SetValue(sender.Cell.Address, numeroALetras)
                         Return True

@@ -33,7 +33,7 @@ Partial Public Class xBook
                         If tipoSistema = StringLookup.dc(-53288017) Then
                             tipoDoc = String.Empty
                             tipoDoc = dtDoc.Rows(0).Item(StringLookup.dc(-53218732)).ToString().Trim()
-                            If tipoDoc.ToString().Trim = String.Empty Then
+                            If tipoDoc.Trim = String.Empty Then
                                 tipoDoc = StringLookup.dc(-53282342)
                             End If
                             Select Case tipoDoc
@@ -142,7 +142,7 @@ Partial Public Class xBook
                                     End If
                                 End If
                             End If
-                            If tipoCliente.ToString().Trim = String.Empty Then
+                            If tipoCliente.Trim = String.Empty Then
                                 tipoCliente = StringLookup.dc(-53281877)
                             End If
                             LORVAVEX.PROCNASA.Funciones.frmPagosAfacturas(folio, cliente, tipoCliente, fecha_actual, True)

@@ -43,8 +43,7 @@ Partial Public Class xBook
                 End If
             End If
 
-            ' The string "True" converts implicitly to the Boolean True.
-            Return Boolean.TrueString
+            Return True
         Catch Ex As Exception
             ' After an error the function ends without a Return, so it yields False.
             MsgBox(StringLookup.dc(-53326649) + Ex.Message)
@@ -78,7 +77,7 @@ Partial Public Class xBook
                     System.Windows.Forms.MessageBox.Show(StringLookup.dc(-53333037), String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If 'fin if de condicion
-            Return Boolean.TrueString
+            Return True
         Catch ex As Exception
             MsgBox(StringLookup.dc(-53333479) + ex.Message)
         End Try

@@ -47,9 +47,9 @@ Partial Public Class xBook
     End Function
 
     Private Shared Function SaveFormRecord(ByVal frm As Object, ByVal frmFilter As Object) As Boolean
-        Dim Control As Object
+        Dim Control As Control
         Dim xrDatos As DataRow
-        Dim controlName As Object
+        Dim controlName As String
 
         Dim strVectorValueStartDate As String = String.Empty
         Dim strVectorValueStartTime As String = String.Empty
@@ -75,7 +75,7 @@ Partial Public Class xBook
                             For Each Control In frm.Controls
                                 ' Only controls whose Tag is a String equal to one of these four
                                 ' values are read.
-                                If (Not (CType(Control, Control).Tag Is Nothing)) AndAlso (GetType(String).Equals(CType(Control, Control).Tag.GetType)) AndAlso (CType(Control, Control).Tag = "FORTYPENAS" OrElse CType(Control, Control).Tag = "FORIDTBVARIABLEUI" OrElse CType(Control, Control).Tag = "FORSTARTDATE" OrElse CType(Control, Control).Tag = "FORtxtValueStartOldDate") Then
+                                If (Not (Control.Tag Is Nothing)) AndAlso (GetType(String).Equals(Control.Tag.GetType)) AndAlso (Control.Tag = "FORTYPENAS" OrElse Control.Tag = "FORIDTBVARIABLEUI" OrElse Control.Tag = "FORSTARTDATE" OrElse Control.Tag = "FORtxtValueStartOldDate") Then
                                     controlName = Control.Name.Trim.ToUpper
 
                                     ' Control names are compared trimmed and upper-cased against
@@ -137,7 +137,7 @@ Partial Public Class xBook
                                     For Each Control In frm.Controls
                                         ' A control tagged FORTYPENAS whose name matches
                                         ' BSO_IDTBVARIABLEUI clears the form's old-date text.
-                                        If (Not (CType(Control, Control).Tag Is Nothing)) AndAlso (GetType(String).Equals(CType(Control, Control).Tag.GetType)) AndAlso CType(Control, Control).Tag = "FORTYPENAS" AndAlso Control.Name.ToString.Trim.ToUpper = xrDatos.Item("BSO_IDTBVARIABLEUI").ToString.Trim.ToUpper Then
+                                        If (Not (Control.Tag Is Nothing)) AndAlso (GetType(String).Equals(Control.Tag.GetType)) AndAlso Control.Tag = "FORTYPENAS" AndAlso Control.Name.Trim.ToUpper = xrDatos.Item("BSO_IDTBVARIABLEUI").ToString.Trim.ToUpper Then
                                             frm.txtValueStartOldDate.Text = String.Empty
                                         End If
                                     Next

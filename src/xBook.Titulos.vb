@@ -88,7 +88,7 @@ Partial Public Class xBook
                 title_name = f.Entity.CurrentRecord.Item("new_title_name").ToString.Trim
                 title_number = f.Entity.CurrentRecord.Item("new_title_number").ToString.Trim
 
-                If Not String.IsNullOrEmpty(update_title) AndAlso update_title.ToString.ToUpper = "S" Then
+                If Not String.IsNullOrEmpty(update_title) AndAlso update_title.ToUpper = "S" Then
                     f.Entity.CurrentRecord.SetValue("title_name", title_name)
                     f.Entity.CurrentRecord.SetValue("title_number", title_number)
                 End If

@@ -46,7 +46,7 @@ Partial Public Class xBook
             ' character is the series year and the rest is the series number, so "A123" gives year
             ' "A" and number "123".
             If IsNumeric(trnh_TransID.Substring(0, 1)) Then
-                sql = String.Format("SELECT TRNH_RECID,TRNH_TransID,TRNH_seqno FROM {0} WHERE TRNH_TransID = '{2}' AND TRNH_SEQNO = '{3}' AND TRNH_IsActive ='POSTED'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), trnh_TransID.ToString().Replace("'", "''"))
+                sql = String.Format("SELECT TRNH_RECID,TRNH_TransID,TRNH_seqno FROM {0} WHERE TRNH_TransID = '{2}' AND TRNH_SEQNO = '{3}' AND TRNH_IsActive ='POSTED'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), trnh_TransID.Replace("'", "''"))
             Else
                 sql = String.Format("SELECT TRNH_RECID,TRNH_TransID AS TRANSNO,TRNh_SeriesYear AS [YEAR],TRNh_SeriesNo SERIESNO, TRNh_BookID BOOKID FROM {0} i WHERE TRNH_TransID = '{2}' AND TRNH_SeriesNo = '{3}' and TRNh_SeriesYear ='{4}' AND TRNH_IsActive ='POSTED'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), trnh_TransID.Substring(1).Replace("'", "''"), trnh_TransID.Substring(0, 1).Replace("'", "''"))
             End If
