@@ -24,15 +24,13 @@ Partial Public Class xBook
 
             If Not String.IsNullOrEmpty(requiredIndentifierKey) And Not String.IsNullOrEmpty(LinkedKey) Then
 
-                Dim ds_Required As DataTable = Nothing
                 Dim Required As String = String.Empty
 
-                ds_Required = SqlHelper.ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) _
+                Dim ds_Required As DataTable = SqlHelper.ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) _
                                                                              & requiredIndentifierKey.Replace("'", "''") & StringLookup.dc(-53325535) _
                                                                              & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
                 If Not ds_Required Is Nothing Then
                     If ds_Required.Rows.Count > 0 Then
-                        Required = String.Empty
                         Required = ds_Required.Rows(0).Item(StringLookup.dc(-53323898)).ToString().Trim()
                         If (Required = StringLookup.dc(-53323881) Or Required = StringLookup.dc(-53323873) Or Required = StringLookup.dc(-53323865)) And LinkedKey <> StringLookup.dc(-53323857) Then
                             MessageBox.Show(StringLookup.dc(-53323852), String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -45,14 +43,11 @@ Partial Public Class xBook
                         End If
                     End If
                 End If
-                Dim ds_detalle As DataTable = Nothing
-                ds_detalle = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324151) & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") & StringLookup.dc(-53325535) _
+                Dim ds_detalle As DataTable = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324151) & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") & StringLookup.dc(-53325535) _
                 & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
                 If Not ds_detalle Is Nothing AndAlso ds_detalle.Rows.Count > 0 Then
-                    Dim cantidadDetailRecords As Integer = 0
-                    cantidadDetailRecords = CInt(ds_detalle.Rows(0).Item(StringLookup.dc(-53286412)).ToString().Trim())
-                    Dim ds_HeaderCtaConta As DataTable = Nothing
-                    ds_HeaderCtaConta = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324107) & StringLookup.dc(-53324067) & cantidadDetailRecords & StringLookup.dc(-53324046) _
+                    Dim cantidadDetailRecords As Integer = CInt(ds_detalle.Rows(0).Item(StringLookup.dc(-53286412)).ToString().Trim())
+                    Dim ds_HeaderCtaConta As DataTable = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324107) & StringLookup.dc(-53324067) & cantidadDetailRecords & StringLookup.dc(-53324046) _
                                                                 & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
                     If Not ds_HeaderCtaConta Is Nothing Then
                         If ds_HeaderCtaConta.Rows.Count = 0 Then
@@ -123,20 +118,16 @@ Partial Public Class xBook
                     Throw New Exception(StringLookup.dc(-53324388))
                 End If
 
-                Dim ds_Required As DataTable = Nothing
-
-                ds_Required = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.HeaderTableName & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") _
+                Dim ds_Required As DataTable = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.HeaderTableName & StringLookup.dc(-53323954) & requiredIndentifierKey.Replace("'", "''") _
                                                                                  & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
 
 
                 If Not ds_Required Is Nothing Then
                     If ds_Required.Rows.Count > 0 Then
 
-                        Dim cantidadDetailRecords As Integer = 0
-                        cantidadDetailRecords = CInt(ds_Required.Rows(0).Item(StringLookup.dc(-53286412)).ToString().Trim())
+                        Dim cantidadDetailRecords As Integer = CInt(ds_Required.Rows(0).Item(StringLookup.dc(-53286412)).ToString().Trim())
 
-                        Dim ds_detalle As DataTable = Nothing
-                        ds_detalle = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.DetailTableName _
+                        Dim ds_detalle As DataTable = SqlHelper.ExecuteDatatable(StringLookup.dc(-53324329) & CatalogReq.DetailTableName _
                                                             & StringLookup.dc(-53324067) & cantidadDetailRecords & StringLookup.dc(-53324046) & StringLookup.dc(-53323921), CONFIG.SystemConnectionString)
 
                         If Not ds_detalle Is Nothing Then
@@ -196,8 +187,6 @@ Partial Public Class xBook
 
             If Not String.IsNullOrEmpty(Status) And Not String.IsNullOrEmpty(Department) And Not String.IsNullOrEmpty(Collector) Then
 
-                sqlQuery = String.Empty
-                dt_Cuenta = Nothing
                 sqlQuery = StringLookup.dc(-53324785)
                 sqlQuery = sqlQuery & StringLookup.dc(-53324756) & Status.Replace("'", "''") & StringLookup.dc(-53324722) & Department.Replace("'", "''") & StringLookup.dc(-53324702) & Collector.Replace("'", "''") & StringLookup.dc(-53324046)
                 sqlQuery &= StringLookup.dc(-53324675)

@@ -271,7 +271,6 @@ Partial Public Class xBook
                 strValor1 = CallByName(CallByName(ctrl, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325859)).ToString.Trim
                 strValor2 = CallByName(CallByName(ctrl, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53325845)).ToString.Trim
                 If strValor1 <> String.Empty And strValor2 <> String.Empty Then
-                    dtDatos = Nothing
                     ' Single quotes in both values are doubled before they are placed in the query
                     ' text.
                     dtDatos = SqlHelper.ExecuteDatatable(StringLookup.dc(-53325832) & strValor1.Replace("'", "''") & StringLookup.dc(-53326288) & strValor2.Replace("'", "''") & StringLookup.dc(-53326263), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)

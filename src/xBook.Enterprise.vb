@@ -15,10 +15,9 @@ Partial Public Class xBook
             Dim dFixedAmountTot As Double = 0
             Dim dTotAreaPlanBudge As Double = 0
             Dim strTypeAdjustmentManager As String = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322282)).ToString().Trim()
-            Dim dPercentageManager As Double = 0
             ' Unlike the fields below, this conversion has no fallback, so an empty or non-numeric
             ' value aborts the whole calculation through the outer Catch.
-            dPercentageManager = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270)).ToString().Trim()
+            Dim dPercentageManager As Double = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322270)).ToString().Trim()
             Dim strTypeValueManager As String = CallByName(CallByName(sender, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53322723)).ToString().Trim()
             ' Each of these fields counts as 0 when it is empty or cannot be converted.
             Try

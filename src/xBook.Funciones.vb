@@ -27,7 +27,6 @@ Partial Public Class xBook
             ' If no table is configured for BK000, every series is allowed.
             If Not String.IsNullOrEmpty(TableName) Then
                 Dim sqlPermits As String = String.Format("SELECT * FROM {0}", TableName)
-                dtProhibido = New DataTable
                 dtProhibido = SqlHelper.ExecuteDatatable(sqlPermits, CONFIG.CONN_STRING_BOOK)
                 ' An empty table means no series are restricted. Once the table has any row, a
                 ' user may only use series listed under their own login.
@@ -68,13 +67,9 @@ Partial Public Class xBook
         Try
             Dim docAnterior, docEnc As CLS_Book_Document
             Dim numDocto As Integer
-            Dim tmpOwner As String = String.Empty
-            Dim tmpValor As String = String.Empty
-            Dim tmpTipo As String = String.Empty
-            numDocto = 0
-            tmpOwner = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim
-            tmpValor = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53282381)).ToString.Trim
-            tmpTipo = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281891)).ToString.Trim
+            Dim tmpOwner As String = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281946)).ToString.Trim
+            Dim tmpValor As String = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53282381)).ToString.Trim
+            Dim tmpTipo As String = CallByName(CallByName(f, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53281891)).ToString.Trim
             docEnc = New CLS_Book_Document(New CLS_Book().GetBook("BK000"))
             docEnc.SetNumDocto(1)
             ' This check applies only when document 1 of BK000 names this form's owner.
@@ -134,12 +129,10 @@ Partial Public Class xBook
             DocumentoAutorizacion.SetNumDocto(1)
 
             If Not DocumentoAutorizacion.dtEnc Is Nothing AndAlso DocumentoAutorizacion.dtEnc.Rows.Count > 0 AndAlso DocumentoAutorizacion.dtEnc.Rows(0).Item("SerieOwner") = tmpOwner AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("UsrNumSerie").Value) AndAlso dgv.CurrentRow.Cells("UsrNumSerie").Value.ToString.Trim <> String.Empty AndAlso Not String.IsNullOrEmpty(dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value) AndAlso dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value.ToString.Trim <> String.Empty Then
-                Dim tmpUserSerie As String = String.Empty
-                Dim tmpTotAuth As String = String.Empty
                 ' The first lookup yields a series. The second maps that series and the row number
                 ' to an authorization id, which then selects CantAuth for the row's series.
-                tmpUserSerie = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329210), StringLookup.dc(-53329644), StringLookup.dc(-53282012)), CONFIG.SystemConnectionString))
-                tmpTotAuth = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329628), tmpUserSerie.ToString, numRenglon), CONFIG.SystemConnectionString))
+                Dim tmpUserSerie As String = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329210), StringLookup.dc(-53329644), StringLookup.dc(-53282012)), CONFIG.SystemConnectionString))
+                Dim tmpTotAuth As String = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329628), tmpUserSerie.ToString, numRenglon), CONFIG.SystemConnectionString))
 
                 BookDocument2 = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpTotAuth, "'", "''") & "'")
 
@@ -313,8 +306,6 @@ Partial Public Class xBook
                             If String.Empty <> dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value.ToString Then
                                 If dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value.ToString.Trim <> String.Empty Then
                                     Dim numRenglon As Integer = CInt(dgv.CurrentRow.Cells(StringLookup.dc(-53282457)).Value)
-                                    tmpUserSerie = String.Empty
-                                    tmpTotAuth = String.Empty
                                     tmpSql = String.Format(StringLookup.dc(-53329210), StringLookup.dc(-53329644), StringLookup.dc(-53282012))
                                     tmpUserSerie = CStr(SqlHelper.ExecuteScalar(tmpSql, CONFIG.SystemConnectionString))
                                     tmpSql = String.Format(StringLookup.dc(-53329628), tmpUserSerie.ToString, numRenglon)

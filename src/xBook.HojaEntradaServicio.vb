@@ -19,10 +19,9 @@ Partial Public Class xBook
     ''' an empty user, a non-matching user, an empty number and a sheet that is not found.
     ''' </summary>
     Private Shared Function ProcessBookDocument(ByVal frm As Object, ByVal arg As Object) As Boolean
-        Dim dgvItems As New DataGridView
         ' frm is late bound, so the grid and every CallByName below resolve at run time and fail
         ' only when reached, inside the Try.
-        dgvItems = frm.dgItemDocto
+        Dim dgvItems As DataGridView = frm.dgItemDocto
         Dim idx As Integer
         Dim r1 As Integer
         Dim dtRef As DataTable
@@ -71,7 +70,6 @@ Partial Public Class xBook
                                 ' purchase-order check below is used instead.
                                 If CallByName(CallByName(CallByName(frm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get) <> String.Empty Then
 
-                                    dtRef = New DataTable
                                     ' Convert.ToInt32 throws on non-numeric text, which ends in
                                     ' the Catch.
                                     num = Convert.ToInt32(CallByName(CallByName(CallByName(frm, StringLookup.dc(-53281069), CallType.Get), StringLookup.dc(-53281053), CallType.Get), StringLookup.dc(-53282243), CallType.Get))
@@ -213,8 +211,7 @@ Partial Public Class xBook
                                             ' and the three line columns start at 0 and are filled
                                             ' below.
                                             Dim sql As String = String.Format("select conceptId,conceptDesc,isnull(conceptRefer,'') as conceptRefer,round(monNetSum,2,1) as monNetSum,percentDisc,isnull(mondisc,0) as mondisc,qtyMeasure,percentMU,isnull(monmarkupDoc,0) as monmarkupDoc,ideFile,isnull(conceptDescAlt,-1) as conceptDescAlt, 0 as monTotLine, 0 as monDiscLine, 0 as monMarkLine from eBOOK_DOC1 WITH (NOLOCK) where ideDoc = '{0}'", docId)
-                                            Dim dtatab As New DataTable
-                                            dtatab = SqlHelper.ExecuteDatatable(sql, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
+                                            Dim dtatab As DataTable = SqlHelper.ExecuteDatatable(sql, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
                                             If Not dtatab Is Nothing Then
                                                 If dtatab.Rows.Count > 0 Then
                                                     For idx = 0 To dtatab.Rows.Count - 1

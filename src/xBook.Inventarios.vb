@@ -78,8 +78,6 @@ Partial Public Class xBook
                         If Not String.IsNullOrEmpty(grdDat.CurrentRow.Cells("Cantidad").Value) AndAlso grdDat.CurrentRow.Cells("Cantidad").Value.ToString().Trim <> String.Empty Then
                             strNumArt = grdDat.CurrentRow.Cells("UC").Value
 
-                            dtResult = New DataTable
-
                             dtResult = SqlHelper.ExecuteDatatable("SELECT iNumEsc FROM STRUCTURA_EMPRESA_CONFIG", CONFIG.SystemConnectionString)
 
                             If Not dtResult Is Nothing AndAlso dtResult.Rows.Count > 0 AndAlso dtResult.Rows(0)("iNumEsc").ToString().Trim <> String.Empty Then

@@ -14,16 +14,13 @@ Partial Public Class xBook
             End If
             If Not String.IsNullOrEmpty(folio) Then
 
-                dtDoc = Nothing
-
                 dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio.Replace("'", "''") & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
 
                 If dtDoc IsNot Nothing Then
 
                     If dtDoc.Rows.Count > 0 Then
                         Dim tipoSistema As String = StringLookup.dc(-53288017)
-                        Dim CtrlSys As DataTable = Nothing
-                        CtrlSys = ExecuteDatatable(StringLookup.dc(-53218311), SystemConnectionString)
+                        Dim CtrlSys As DataTable = ExecuteDatatable(StringLookup.dc(-53218311), SystemConnectionString)
                         If CtrlSys IsNot Nothing Then
                             If CtrlSys.Rows.Count > 0 Then
                                 tipoSistema = CtrlSys.Rows(0).Item(StringLookup.dc(-53218761)).ToString().Trim()
@@ -31,7 +28,6 @@ Partial Public Class xBook
                         End If
 
                         If tipoSistema = StringLookup.dc(-53288017) Then
-                            tipoDoc = String.Empty
                             tipoDoc = dtDoc.Rows(0).Item(StringLookup.dc(-53218732)).ToString().Trim()
                             If tipoDoc.Trim = String.Empty Then
                                 tipoDoc = StringLookup.dc(-53282342)
@@ -61,8 +57,7 @@ Partial Public Class xBook
                             End Select
                         End If
 
-                        Dim tipoDocPagos As String = String.Empty
-                        tipoDocPagos = dtDoc.Rows(0).Item(StringLookup.dc(-53323898)).ToString().Trim()
+                        Dim tipoDocPagos As String = dtDoc.Rows(0).Item(StringLookup.dc(-53323898)).ToString().Trim()
                         If tipoDocPagos = StringLookup.dc(-53323881) Or tipoDocPagos = StringLookup.dc(-53323873) Or tipoDocPagos = StringLookup.dc(-53323865) Then
                             CallByName(CallByName(CallByName(Book, StringLookup.dc(-53325631), CallType.Get), StringLookup.dc(-53325593), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53324249), StringLookup.dc(-53323857))
                         End If
@@ -116,11 +111,9 @@ Partial Public Class xBook
             End If
             If Not String.IsNullOrEmpty(folio) And Not String.IsNullOrEmpty(cliente) Then
 
-                dtDoc = Nothing
                 dtDoc = ExecuteDatatable(StringLookup.dc(-53323998) & StringLookup.dc(-53323954) & folio.Replace("'", "''") & StringLookup.dc(-53325535) & StringLookup.dc(-53323921), SystemConnectionString)
                 If dtDoc IsNot Nothing Then
                     If dtDoc.Rows.Count > 0 Then
-                        tipoDocPagos = String.Empty
                         Dim tipoDocActual As String = dtDoc.Rows(0).Item(StringLookup.dc(-53218732)).ToString().Trim()
                         tipoDocPagos = dtDoc.Rows(0).Item(StringLookup.dc(-53323898)).ToString().Trim()
 
@@ -193,7 +186,6 @@ Partial Public Class xBook
                     folio = StringLookup.dc(-53282012)
                 End If
                 fecha_actual = tbl_ma_doc_mat.CurrentRow.Cells(StringLookup.dc(-53219191)).Value.ToString().Trim()
-                tbl_mh_doc_mat = Nothing
                 tbl_mh_doc_mat = ExecuteDatatable(StringLookup.dc(-53219162) & fecha_actual, SystemConnectionString)
                 If tbl_mh_doc_mat IsNot Nothing Then
                     If tbl_mh_doc_mat.Rows.Count > 0 Then

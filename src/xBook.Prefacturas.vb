@@ -173,11 +173,9 @@ Partial Public Class xBook
                 ' instead.
                 Dim EmprStrSql As String = Convert.ToString(SqlHelper.ExecuteScalar("select rtrim(ltrim(DatosAdicionales)) from empr where ClasifEmpr=60", [GLOBAL].CONFIG.SystemConnectionString))
                 If Not String.IsNullOrEmpty(EmprStrSql) Then
-                    Dim dtblEstima As DataTable = Nothing
-                    dtblEstima = SqlHelper.ExecuteDatatable("execute " & EmprStrSql & " 0,'ESTCCD'" & "exec spEstimaInfo '~'", [GLOBAL].CONFIG.SystemConnectionString)
+                    Dim dtblEstima As DataTable = SqlHelper.ExecuteDatatable("execute " & EmprStrSql & " 0,'ESTCCD'" & "exec spEstimaInfo '~'", [GLOBAL].CONFIG.SystemConnectionString)
                     If dtblEstima IsNot Nothing AndAlso dtblEstima.Rows.Count > 0 Then
-                        Dim strNumDocS As String = String.Empty
-                        strNumDocS = dtblEstima.Rows(0)("NumDoc").ToString.Trim
+                        Dim strNumDocS As String = dtblEstima.Rows(0)("NumDoc").ToString.Trim
                         ' The document takes the number before the counter is advanced. If the
                         ' call below throws, the number stays assigned and the counter is
                         ' unchanged.

@@ -28,7 +28,6 @@ Partial Public Class xBook
                 ' Both codes must be non-empty before querying; if either is blank, no check runs
                 ' and the method returns True.
                 If codigo1 <> String.Empty And codigo2 <> String.Empty Then
-                    dtDatos = Nothing
                     ' Single quotes are doubled so each code stays inside its SQL string literal.
                     dtDatos = SqlHelper.ExecuteDatatable(StringLookup.dc(-53325832) + codigo1.Replace("'", "''") + StringLookup.dc(-53326782) + codigo2.Replace("'", "''") + StringLookup.dc(-53326745), CONFIG.SystemConnectionString)
                     If dtDatos IsNot Nothing AndAlso dtDatos.Rows.Count > 0 Then
@@ -59,8 +58,7 @@ Partial Public Class xBook
             If CallByName(Book, StringLookup.dc(-53283274), CallType.Get) IsNot Nothing Then 'if de condicion
                 Dim Cedula As String = CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53326612)).ToString.Trim
                 Dim ws As New WSConsultaCiudadano.ConsultaCiudadanoClient
-                Dim datDatosCiud As New WSConsultaCiudadano.ciudadano
-                datDatosCiud = ws.BusquedaPorNui(StringLookup.dc(-53326607), StringLookup.dc(-53333242), StringLookup.dc(-53333233), StringLookup.dc(-53333217), Cedula)
+                Dim datDatosCiud As WSConsultaCiudadano.ciudadano = ws.BusquedaPorNui(StringLookup.dc(-53326607), StringLookup.dc(-53333242), StringLookup.dc(-53333233), StringLookup.dc(-53333217), Cedula)
                 ' Fields are written before the error code is checked, so a failed lookup still
                 ' overwrites them with whatever the service returned.
                 CallByName(CallByName(Book, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53333204), datDatosCiud.Nombre)

@@ -16,8 +16,6 @@ Partial Public Class xBook
             Dim total_amount As Double
             Dim ct_logic As String = String.Empty
 
-            total_amount = 0
-
             If Not f.MasterDetail.HeaderRecord Is Nothing And Not f.MasterDetail.DetailRecord Is Nothing Then
                 ct_base = f.MasterDetail.HeaderRecord.Item("ct_base").ToString.Trim
                 ct_logic = f.MasterDetail.DetailRecord.Item("ct_logic").ToString.Trim
@@ -27,7 +25,6 @@ Partial Public Class xBook
                 If String.IsNullOrEmpty(ct_base) Then
                     ct_base = "ct_logic"
                 End If
-                ds = Nothing
                 ds = DataAccess.SqlHelper.ExecuteDatatable("select * from xbook.ct_logic where ct_logic  ='" & ct_logic.Replace("'", "''") & "'", CONFIG.SystemConnectionString)
 
                 If Not ds Is Nothing AndAlso ds.Rows.Count > 0 Then
@@ -61,12 +58,10 @@ Partial Public Class xBook
                 ct_short_name = f.MasterDetail.DetailRecord.Item("ct_short_name").ToString.Trim
 
                 If String.IsNullOrEmpty(ct_base) And Not String.IsNullOrEmpty(ct_short_name) Then
-                    Dim ds As DataTable = Nothing
-                    ds = DataAccess.SqlHelper.ExecuteDatatable("select * from xbook.ct_logic where ct_short_name  ='" & ct_short_name.Replace("'", "''") & "'", CONFIG.SystemConnectionString)
+                    Dim ds As DataTable = DataAccess.SqlHelper.ExecuteDatatable("select * from xbook.ct_logic where ct_short_name  ='" & ct_short_name.Replace("'", "''") & "'", CONFIG.SystemConnectionString)
 
                     If Not ds Is Nothing AndAlso ds.Rows.Count > 0 Then
-                        Dim ct_value As String = String.Empty
-                        ct_value = ds.Rows(0).Item("ct_base").ToString.Trim
+                        Dim ct_value As String = ds.Rows(0).Item("ct_base").ToString.Trim
                         f.MasterDetail.HeaderRecord.SetValue("ct_base", ct_value)
                     End If
                 End If
@@ -143,8 +138,7 @@ Partial Public Class xBook
             If Not f.CurrentRecord Is Nothing Then
                 Dim strdocument As String = f.CurrentRecord.Item("document_path").ToString.Trim()
                 If Not String.IsNullOrEmpty(strdocument) Then
-                    Dim args As String = String.Empty
-                    args = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login & "," & LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password & "," & strdocument
+                    Dim args As String = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login & "," & LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password & "," & strdocument
 
                     Shell(String.Concat("DocumentViewer.exe ", args), 1)
                 Else
@@ -180,7 +174,6 @@ Partial Public Class xBook
 
                     ds = DataAccess.SqlHelper.ExecuteDatatable(consult, CONFIG.SystemConnectionString)
                     If Not ds Is Nothing AndAlso ds.Rows.Count > 0 Then
-                        m_unitario = 0
                         m_unitario = CDbl(ds.Rows(0).Item("total_amount"))
 
                         f.CurrentRecord.SetValue("imputation_amount", m_unitario)

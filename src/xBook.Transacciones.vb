@@ -50,7 +50,6 @@ Partial Public Class xBook
             Else
                 sql = String.Format("SELECT TRNH_RECID,TRNH_TransID AS TRANSNO,TRNh_SeriesYear AS [YEAR],TRNh_SeriesNo SERIESNO, TRNh_BookID BOOKID FROM {0} i WHERE TRNH_TransID = '{2}' AND TRNH_SeriesNo = '{3}' and TRNh_SeriesYear ='{4}' AND TRNH_IsActive ='POSTED'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), trnh_TransID.Substring(1).Replace("'", "''"), trnh_TransID.Substring(0, 1).Replace("'", "''"))
             End If
-            dt = New DataTable
             dt = SqlHelper.ExecuteDatatable(sql, CONFIG.SystemConnectionString)
             If dt.Rows.Count > 0 Then
                 MessageBox.Show(String.Format(StringLookup.dc(-53334557), dt.Rows(0)("TRANSNO").ToString, dt.Rows(0)("COUNTER").ToString))
@@ -58,7 +57,6 @@ Partial Public Class xBook
             End If
 
             Dim sqla As String = String.Format("SELECT TRNH_RECID AS TRANSNO,TRNh_SeriesYear AS [YEAR],TRNh_SeriesNo SERIESNO, TRNh_BookID BOOKID FROM {0} i WHERE TRNh_SeriesNo = '{3}' and TRNh_SeriesYear ='{4}' AND TRNH_IsActive ='A'", cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnh_TransID.Replace("'", "''"), If(IsNumeric(trnh_TransID.Substring(0, 1)), trnh_TransID, trnh_TransID.Substring(1)).Replace("'", "''"), If(IsNumeric(trnh_TransID.Substring(0, 1)), String.Empty, trnh_TransID.Substring(0, 1)).Replace("'", "''"))
-            dta = New DataTable
             dta = SqlHelper.ExecuteDatatable(sqla, CONFIG.SystemConnectionString)
             If dta.Rows.Count > 0 Then
                 ' Only the first active row is compared. Since formNumber falls back to 0, any stored
@@ -119,7 +117,6 @@ Partial Public Class xBook
             cbookinfo = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book().BookType(CallByName(sender, StringLookup.dc(-53286455), CallType.Get))
 
             Dim sql1 As String = String.Format(StringLookup.dc(-53341674), cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnd_Transid1.Replace("'", "''"), Convert.ToString(gridview.CurrentRow.Cells("TRND_SERIESYEAR").Value).Replace("'", "''"))
-            dt1 = New DataTable
             dt1 = SqlHelper.ExecuteDatatable(sql1, CONFIG.SystemConnectionString)
 
             If dt1.Rows.Count > 0 Then
@@ -128,7 +125,6 @@ Partial Public Class xBook
             End If
 
             Dim sql2 As String = String.Format(StringLookup.dc(-53341864), cbookinfo.HeaderTableName, cbookinfo.DetailTableName, trnd_Transid1.Replace("'", "''"), Convert.ToString(gridview.CurrentRow.Cells("TRND_SERIESYEAR").Value).Replace("'", "''"))
-            dt2 = New DataTable
             dt2 = SqlHelper.ExecuteDatatable(sql2, CONFIG.SystemConnectionString)
             If dt2.Rows.Count > 0 Then
                 If Not formNumber = Convert.ToInt32(dt2.Rows(0)("SERIESNO").ToString) Then
