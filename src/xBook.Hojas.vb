@@ -107,7 +107,7 @@ Partial Public Class xBook
         Catch ex As Exception
             MessageBox.Show($"NumeroALetra_Event: { ex.Message}")
         End Try
-        Return Nothing
+        Return False
     End Function
     Public Shared Function EventoDuracPrecio(ByVal Book As Object, ByVal sender As Object) As Boolean
         xBook.DuracionEvento(Book, sender)

@@ -50,7 +50,7 @@ Partial Public Class xBook
 
                 Dim strSqlCvtrUn As String
 
-                strSqlCvtrUn = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{1}'", "Enc_Moneda", strNumMon)
+                strSqlCvtrUn = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{0}'", strNumMon)
 
                 Dim dblCnt As Double
                 Dim strFechaInicio As String
@@ -202,7 +202,7 @@ Partial Public Class xBook
             Dim dtEsc As DataTable
 
             Try
-                Dim strSqlCvtrUn As String = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{1}'", "Enc_Moneda", strNumMon)
+                Dim strSqlCvtrUn As String = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{0}'", strNumMon)
                 Dim objDatsCVt As CLS_BookDataset = New CLS_BookDataset(StringLookup.dc(-53333428), strSqlCvtrUn)
                 strFechaInicio = objDatsCVt.HeaderTable.Rows(0)("FECHAINICIO")
 
@@ -321,7 +321,7 @@ Partial Public Class xBook
                     strNumMon = ClientForm.Core.GetControl("Enc_Moneda").ToString().Trim
 
                     Try
-                        strSqlCvtrUn = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{1}'", "Enc_Moneda", strNumMon)
+                        strSqlCvtrUn = String.Format("EXECUTE procGET_CVTRUNVTA @NumMon = '{0}'", strNumMon)
 
                         Dim objDatsCVt As CLS_BookDataset = New CLS_BookDataset(StringLookup.dc(-53333428), strSqlCvtrUn)
                         strFechaInicio = objDatsCVt.HeaderTable.Rows(0)("FECHAINICIO")

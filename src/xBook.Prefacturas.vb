@@ -121,10 +121,9 @@ Partial Public Class xBook
     End Function
     Public Shared Function cxcObtenerFacturasDelCliente(ByVal Book As Object, ByVal Sender As Object) As Boolean
         Try
-            ' With controls per row the handler does nothing. Nothing converts to False for a
-            ' Boolean result.
+            ' With controls per row the handler does nothing and returns False.
             If Book.ControlsPerRow > 0 Then
-                Return Nothing
+                Return False
             Else
                 Dim dtFacturas As DataTable
                 Dim idCliente As String = String.Empty

@@ -140,7 +140,7 @@ Partial Public Class xBook
                 If Not String.IsNullOrEmpty(strdocument) Then
                     Dim args As String = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login & "," & LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password & "," & strdocument
 
-                    Shell(String.Concat("DocumentViewer.exe ", args), 1)
+                    Shell(String.Concat("DocumentViewer.exe ", args), AppWinStyle.NormalFocus)
                 Else
                     MessageBox.Show("No hay documento asociado", String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
