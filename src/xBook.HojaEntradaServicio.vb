@@ -78,9 +78,9 @@ Partial Public Class xBook
                                     dtRef = SqlHelper.ExecuteDatatable(String.Format("SELECT ideDoc FROM eBOOK_DOC WITH (NOLOCK) WHERE nbrEncDoc = '{0}' and ideEBookCfg = '01'", num), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
                                     If dtRef Is Nothing Then
                                     ElseIf dtRef.Rows.Count > 0 Then
-                                        ' The found document number is written into the field read
-                                        ' at 53 before the comparison. The comparison still uses
-                                        ' the value captured earlier in eb_numdoc.
+                                        ' The found document number is written into the field that
+                                        ' eb_numdoc was read from, before the comparison. The
+                                        ' comparison still uses the value captured in eb_numdoc.
                                         CallByName(CallByName(frm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53281232), dtRef.Rows(0)(0).ToString)
                                         If Not dtRef.Rows(0)(0).ToString = eb_numdoc Then
                                             MsgBox("Este contrato de Hoja de entrada de servicio, ya fue cancelado por el Documento: " & dtRef.Rows(0)(0).ToString)
@@ -108,14 +108,14 @@ Partial Public Class xBook
 
                                 End If
 
-                                ' docId is replaced here. The value from 81 served only the
-                                ' purchase-order check.
+                                ' docId is replaced here. The value from sp_eBook_DOC1_sRecCE
+                                ' served only the purchase-order check.
                                 docId = CInt(SqlHelper.ExecuteScalar(String.Format("sp_SelectentryIde '{0}'", eb_numdoc.Replace("'", "''")), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString))
                                 dtAdvance = SqlHelper.ExecuteDatatable(String.Format("sp_SelectAdvancePayment '{0}'", docId), LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
                                 If Not dtAdvance Is Nothing Then
                                     If dtAdvance.Rows.Count > 0 Then
                                         ' A DBNull first column leaves paymentType empty, so the
-                                        ' "Anticipo" branch at 187 stays off.
+                                        ' "Anticipo" branch below stays off.
                                         paymentType = CStr(IIf(IsDBNull(dtAdvance.Rows(0)(0)), String.Empty, dtAdvance.Rows(0)(0).ToString))
                                     End If
                                 End If
@@ -127,7 +127,7 @@ Partial Public Class xBook
                                     ' and still returns True.
                                     If Not C_Document.dtEnc.Rows.Count <= 0 Then
 
-                                        ' These three fields and the one at 129 are always
+                                        ' These three fields and dc(-53322723) are always
                                         ' overwritten. The fields checked below are filled only
                                         ' when blank, so user entries are kept.
                                         CallByName(CallByName(frm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53323104), C_Document.dtEnc.Rows(0)(StringLookup.dc(-53323104)))
@@ -148,7 +148,7 @@ Partial Public Class xBook
 
                                         If CallByName(CallByName(frm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53282042), CallType.Get, StringLookup.dc(-53328731)).ToString.Trim = "" Then
                                             ' The source column differs from the target field here
-                                            ' and at 152.
+                                            ' and for dc(-53328706).
                                             CallByName(CallByName(frm, StringLookup.dc(-53283274), CallType.Get), StringLookup.dc(-53290230), CallType.Method, StringLookup.dc(-53328731), C_Document.dtEnc.Rows(0)(StringLookup.dc(-53322696)))
                                         End If
 
@@ -196,83 +196,82 @@ Partial Public Class xBook
                                         Dim drows As DataRow() = dt.Select(String.Empty, String.Empty, DataViewRowState.CurrentRows)
                                         ' The lines already in the grid are deleted before the
                                         ' document's lines are loaded.
-
-                                            If Not drows Is Nothing Then
-                                                If drows.Length > 0 Then
-                                                    For Each row As DataRow In drows
-                                                        row.Delete()
-                                                    Next
-                                                End If
-
+                                        If Not drows Is Nothing Then
+                                            If drows.Length > 0 Then
+                                                For Each row As DataRow In drows
+                                                    row.Delete()
+                                                Next
                                             End If
 
-                                            ' ROUND(x,2,1) truncates rather than rounds, so 12.349
-                                            ' becomes 12.34. A missing conceptDescAlt becomes -1,
-                                            ' and the three line columns start at 0 and are filled
-                                            ' below.
-                                            Dim sql As String = String.Format("select conceptId,conceptDesc,isnull(conceptRefer,'') as conceptRefer,round(monNetSum,2,1) as monNetSum,percentDisc,isnull(mondisc,0) as mondisc,qtyMeasure,percentMU,isnull(monmarkupDoc,0) as monmarkupDoc,ideFile,isnull(conceptDescAlt,-1) as conceptDescAlt, 0 as monTotLine, 0 as monDiscLine, 0 as monMarkLine from eBOOK_DOC1 WITH (NOLOCK) where ideDoc = '{0}'", docId)
-                                            Dim dtatab As DataTable = SqlHelper.ExecuteDatatable(sql, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
-                                            If Not dtatab Is Nothing Then
-                                                If dtatab.Rows.Count > 0 Then
-                                                    For idx = 0 To dtatab.Rows.Count - 1
+                                        End If
 
-                                                        Dim row As DataRow
-                                                        row = dt.NewRow()
-                                                        row("conceptid") = dtatab.Rows(idx)("conceptid")
+                                        ' ROUND(x,2,1) truncates rather than rounds, so 12.349
+                                        ' becomes 12.34. A missing conceptDescAlt becomes -1,
+                                        ' and the three line columns start at 0 and are filled
+                                        ' below.
+                                        Dim sql As String = String.Format("select conceptId,conceptDesc,isnull(conceptRefer,'') as conceptRefer,round(monNetSum,2,1) as monNetSum,percentDisc,isnull(mondisc,0) as mondisc,qtyMeasure,percentMU,isnull(monmarkupDoc,0) as monmarkupDoc,ideFile,isnull(conceptDescAlt,-1) as conceptDescAlt, 0 as monTotLine, 0 as monDiscLine, 0 as monMarkLine from eBOOK_DOC1 WITH (NOLOCK) where ideDoc = '{0}'", docId)
+                                        Dim dtatab As DataTable = SqlHelper.ExecuteDatatable(sql, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
+                                        If Not dtatab Is Nothing Then
+                                            If dtatab.Rows.Count > 0 Then
+                                                For idx = 0 To dtatab.Rows.Count - 1
 
-                                                        ' For an advance payment, conceptid takes
-                                                        ' conceptDescAlt. A row without an alternative gets
-                                                        ' -1, and the check at 214 keeps it out as a new
-                                                        ' row.
-                                                        If paymentType = "Anticipo" Then
-                                                            row("conceptid") = dtatab.Rows(idx)("conceptDescAlt")
+                                                    Dim row As DataRow
+                                                    row = dt.NewRow()
+                                                    row("conceptid") = dtatab.Rows(idx)("conceptid")
+
+                                                    ' For an advance payment, conceptid takes
+                                                    ' conceptDescAlt. A row without an alternative gets
+                                                    ' -1, and the conceptid > 0 check below keeps it out
+                                                    ' as a new row.
+                                                    If paymentType = "Anticipo" Then
+                                                        row("conceptid") = dtatab.Rows(idx)("conceptDescAlt")
+                                                    End If
+
+                                                    row(StringLookup.dc(-53281798)) = dtatab.Rows(idx)(StringLookup.dc(-53281798))
+                                                    row(StringLookup.dc(-53291879)) = dtatab.Rows(idx)(StringLookup.dc(-53291879))
+                                                    row(StringLookup.dc(-53282448)) = dtatab.Rows(idx)(StringLookup.dc(-53282448))
+                                                    row(StringLookup.dc(-53282590)) = dtatab.Rows(idx)(StringLookup.dc(-53282590))
+                                                    row("mondisc") = dtatab.Rows(idx)("mondisc")
+
+                                                    ' All three line amounts use conceptid as set above.
+                                                    ' With the dc(-53282590) value 10, the dc(-53282448)
+                                                    ' value 50, mondisc 5 and conceptid 3, this gives
+                                                    ' monTotLine 0.1*50*3 = 15, monDiscLine 0.05*50*3 =
+                                                    ' 7.5 and monMarkLine 50*3 = 150.
+                                                    row("monTotLine") = (dtatab.Rows(idx)(StringLookup.dc(-53282590)) / 100) * row(StringLookup.dc(-53282448)) * row("conceptid")
+                                                    row("monDiscLine") = (dtatab.Rows(idx)("mondisc") / 100) * row(StringLookup.dc(-53282448)) * row("conceptid")
+                                                    row("monMarkLine") = row(StringLookup.dc(-53282448)) * row("conceptid")
+
+                                                    Dim bFind As Boolean = False
+
+                                                    ' Every grid row with the same key is accumulated,
+                                                    ' not just the first, because the loop does not exit
+                                                    ' on a match. Rows added earlier in this loop show
+                                                    ' up through the binding, so repeated keys in the
+                                                    ' query merge into one line.
+                                                    For r1 = 0 To dgvItems.Rows.Count - 1
+                                                        If dgvItems.Rows(r1).Cells(StringLookup.dc(-53281798)).Value = row(StringLookup.dc(-53281798)) Then
+                                                            dgvItems.Rows(r1).Cells("conceptid").Value = CDbl(dgvItems.Rows(r1).Cells("conceptid").Value.ToString) + CDbl(row("conceptid").ToString)
+                                                            dgvItems.Rows(r1).Cells("monTotLine").Value = CDbl(dgvItems.Rows(r1).Cells("monTotLine").Value.ToString) + CDbl(row("monTotLine").ToString)
+                                                            dgvItems.Rows(r1).Cells("monDiscLine").Value = CDbl(dgvItems.Rows(r1).Cells("monDiscLine").Value.ToString) + CDbl(row("monDiscLine").ToString)
+                                                            dgvItems.Rows(r1).Cells("monMarkLine").Value = CDbl(dgvItems.Rows(r1).Cells("monMarkLine").Value.ToString) + CDbl(row("monMarkLine").ToString)
+                                                            bFind = True
                                                         End If
-
-                                                        row(StringLookup.dc(-53281798)) = dtatab.Rows(idx)(StringLookup.dc(-53281798))
-                                                        row(StringLookup.dc(-53291879)) = dtatab.Rows(idx)(StringLookup.dc(-53291879))
-                                                        row(StringLookup.dc(-53282448)) = dtatab.Rows(idx)(StringLookup.dc(-53282448))
-                                                        row(StringLookup.dc(-53282590)) = dtatab.Rows(idx)(StringLookup.dc(-53282590))
-                                                        row("mondisc") = dtatab.Rows(idx)("mondisc")
-
-                                                        ' All three line amounts use conceptid as set above.
-                                                        ' With the dc(-53282590) value 10, the dc(-53282448)
-                                                        ' value 50, mondisc 5 and conceptid 3, this gives
-                                                        ' monTotLine 0.1*50*3 = 15, monDiscLine 0.05*50*3 =
-                                                        ' 7.5 and monMarkLine 50*3 = 150.
-                                                        row("monTotLine") = (dtatab.Rows(idx)(StringLookup.dc(-53282590)) / 100) * row(StringLookup.dc(-53282448)) * row("conceptid")
-                                                        row("monDiscLine") = (dtatab.Rows(idx)("mondisc") / 100) * row(StringLookup.dc(-53282448)) * row("conceptid")
-                                                        row("monMarkLine") = row(StringLookup.dc(-53282448)) * row("conceptid")
-
-                                                        Dim bFind As Boolean = False
-
-                                                        ' Every grid row with the same key is accumulated,
-                                                        ' not just the first, because the loop does not exit
-                                                        ' on a match. Rows added earlier in this loop show
-                                                        ' up through the binding, so repeated keys in the
-                                                        ' query merge into one line.
-                                                        For r1 = 0 To dgvItems.Rows.Count - 1
-                                                            If dgvItems.Rows(r1).Cells(StringLookup.dc(-53281798)).Value = row(StringLookup.dc(-53281798)) Then
-                                                                dgvItems.Rows(r1).Cells("conceptid").Value = CDbl(dgvItems.Rows(r1).Cells("conceptid").Value.ToString) + CDbl(row("conceptid").ToString)
-                                                                dgvItems.Rows(r1).Cells("monTotLine").Value = CDbl(dgvItems.Rows(r1).Cells("monTotLine").Value.ToString) + CDbl(row("monTotLine").ToString)
-                                                                dgvItems.Rows(r1).Cells("monDiscLine").Value = CDbl(dgvItems.Rows(r1).Cells("monDiscLine").Value.ToString) + CDbl(row("monDiscLine").ToString)
-                                                                dgvItems.Rows(r1).Cells("monMarkLine").Value = CDbl(dgvItems.Rows(r1).Cells("monMarkLine").Value.ToString) + CDbl(row("monMarkLine").ToString)
-                                                                bFind = True
-                                                            End If
-                                                        Next
-
-                                                        ' The conceptid > 0 check applies only to new rows.
-                                                        ' Matched rows have already been updated above,
-                                                        ' whatever their value.
-                                                        If Not bFind Then
-                                                            If row("conceptid") > 0 Then
-                                                                dt.Rows.Add(row)
-                                                            End If
-                                                        End If
-
                                                     Next
 
-                                                End If
+                                                    ' The conceptid > 0 check applies only to new rows.
+                                                    ' Matched rows have already been updated above,
+                                                    ' whatever their value.
+                                                    If Not bFind Then
+                                                        If row("conceptid") > 0 Then
+                                                            dt.Rows.Add(row)
+                                                        End If
+                                                    End If
+
+                                                Next
+
                                             End If
+                                        End If
 
                                         Dim sum_monTotLine As Double = 0
                                         Dim sum_monNetSum As Double = 0

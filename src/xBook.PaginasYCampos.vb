@@ -178,10 +178,6 @@ Partial Public Class xBook
         End Try
     End Function
 
-    Private Shared Sub Placeholder(ByVal value As String)
-
-    End Sub
-
     ''' <summary>
     ''' Calcular la duracion
     ''' </summary>

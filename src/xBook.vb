@@ -131,10 +131,9 @@ Partial Public Class xBook
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53302962)
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53303285)
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53303221)
-            ' The blocks starting here and at 113, 119 and 125 follow one six-key pattern and
-            ' differ only in their second and sixth pieces. One key recurs throughout this
-            ' rule, also at 88, 92, 133 and 154. Keep that shape when adding or removing a
-            ' block.
+            ' This block and the three after it follow one six-key pattern and differ only in
+            ' their second and sixth pieces. One key recurs throughout this rule. Keep that
+            ' shape when adding or removing a block.
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53303103)
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53303054)
             dr(StringLookup.GetString(-53297614)) &= StringLookup.GetString(-53301404)
@@ -265,7 +264,7 @@ Partial Public Class xBook
             dr(StringLookup.GetString(-53297614)) = String.Empty
             dt.Rows.Add(dr)
             dr = dt.NewRow()
-            ' This row reuses number 10, and the row at 244 reuses 12, so the number column is
+            ' This row reuses number 10, and a row below reuses 12, so the number column is
             ' not a unique key. A filter on number 10 returns two rows, and no primary key is
             ' set that would reject the duplicate.
             dr(StringLookup.GetString(-53297654)) = 10
