@@ -10,7 +10,7 @@ Partial Public Class xBook
     ''' <param name="vista">vista donde se ejecutó el evento</param>
     ''' <returns>True/False según se realice la validación</returns>
     Private Shared Function SaveBookRow(ByVal linea As Object, ByVal vista As Object) As Boolean
-        Dim vRowDgv As DataGridView
+        Dim vDgv As DataGridView
         Dim vCont As Double = 0
         Dim vCant As Double = 0
         Dim vEstivas As String = String.Empty
@@ -26,7 +26,7 @@ Partial Public Class xBook
 
         Try
             ' If the view is not a DataGridView, the row is accepted with no validation.
-            vRowDgv = CType(vista, DataGridView)
+            vDgv = CType(vista, DataGridView)
         Catch
             Return True
         End Try
@@ -41,14 +41,14 @@ Partial Public Class xBook
             Return False
         End If
         Try
-            If (Not String.IsNullOrEmpty(vRowDgv.CurrentRow.Cells("ccod_conte").Value)) AndAlso vRowDgv.CurrentRow.Cells("ccod_conte").Value.ToString.Trim <> String.Empty Then
-                Dim vCodtain As String = vRowDgv.CurrentRow.Cells("ccod_conte").Value
+            If (Not String.IsNullOrEmpty(vDgv.CurrentRow.Cells("ccod_conte").Value)) AndAlso vDgv.CurrentRow.Cells("ccod_conte").Value.ToString.Trim <> String.Empty Then
+                Dim vCodtain As String = vDgv.CurrentRow.Cells("ccod_conte").Value
                 ' Single quotes are doubled because the code is embedded in SQL text built by
                 ' String.Format.
                 Dim vCodtainSql As String = vCodtain.Replace("'", "''")
                 Try
                     ' A nnum_conte value that is empty or not numeric is treated as quantity 0.
-                    vCant = vRowDgv.CurrentRow.Cells("nnum_conte").Value
+                    vCant = vDgv.CurrentRow.Cells("nnum_conte").Value
                 Catch
                     vCant = 0
                 End Try
@@ -90,7 +90,7 @@ Partial Public Class xBook
                     vPesoTar = CDbl(ProcLorvavex.DataAccess.SqlHelper.ExecuteScalar(vSql, ProcLorvavex.[GLOBAL].CONFIG.SystemConnectionString))
                     vSql = String.Format(StringLookup.GetString(-53323221) & vSCDL & StringLookup.GetString(-53282626), vCodtainSql)
                     vEstivas = CStr(ProcLorvavex.DataAccess.SqlHelper.ExecuteScalar(vSql, ProcLorvavex.[GLOBAL].CONFIG.SystemConnectionString))
-                    vRowDgv.CurrentRow.Cells(StringLookup.GetString(-53323190)).Value = vEstivas
+                    vDgv.CurrentRow.Cells(StringLookup.GetString(-53323190)).Value = vEstivas
                     vSql = String.Format(StringLookup.GetString(-53323176) & vSCDL & StringLookup.GetString(-53282626), vCodtainSql)
                     vPesoNet = CDbl(ProcLorvavex.DataAccess.SqlHelper.ExecuteScalar(vSql, ProcLorvavex.[GLOBAL].CONFIG.SystemConnectionString))
                     vSql = String.Format(StringLookup.GetString(-53323134) & vSCDL & StringLookup.GetString(-53282626), vCodtainSql)
@@ -100,19 +100,19 @@ Partial Public Class xBook
                     ' Weights are written only when there is no header table name or the header
                     ' value is empty. Otherwise the existing weight cells are left unchanged.
                     If String.IsNullOrEmpty(vTablaEnc) Then
-                        vRowDgv.CurrentRow.Cells(StringLookup.GetString(-53282590)).Value = vPesoNet
-                        vRowDgv.CurrentRow.Cells(StringLookup.GetString(-53281017)).Value = vPesoBruto
+                        vDgv.CurrentRow.Cells(StringLookup.GetString(-53282590)).Value = vPesoNet
+                        vDgv.CurrentRow.Cells(StringLookup.GetString(-53281017)).Value = vPesoBruto
                     ElseIf vValorEnc.Length = 0 Then
-                        vRowDgv.CurrentRow.Cells(StringLookup.GetString(-53282590)).Value = vPesoNet
-                        vRowDgv.CurrentRow.Cells(StringLookup.GetString(-53281017)).Value = vPesoBruto
+                        vDgv.CurrentRow.Cells(StringLookup.GetString(-53282590)).Value = vPesoNet
+                        vDgv.CurrentRow.Cells(StringLookup.GetString(-53281017)).Value = vPesoBruto
                     End If
                     Try
                         ' The duplicate check runs after the estivas and weight cells have been
                         ' written, so those cells stay filled even when the row is rejected. Rows
                         ' whose code is DBNull are skipped, and the current row is excluded by
                         ' index.
-                        For Each vFila As DataGridViewRow In vRowDgv.Rows
-                            If vFila.Index <> vRowDgv.CurrentRow.Index AndAlso Not IsDBNull(vFila.Cells("ccod_conte").Value) AndAlso vFila.Cells("ccod_conte").Value = vCodtain Then
+                        For Each vFila As DataGridViewRow In vDgv.Rows
+                            If vFila.Index <> vDgv.CurrentRow.Index AndAlso Not IsDBNull(vFila.Cells("ccod_conte").Value) AndAlso vFila.Cells("ccod_conte").Value = vCodtain Then
                                 MsgBox(String.Format(StringLookup.GetString(-53323646), vCodtain))
                                 Return False
                             End If
@@ -132,20 +132,20 @@ Partial Public Class xBook
                             If vCant > vPesoTar Then
                                 MessageBox.Show(String.Format("No existe saldos suficientes para recibir [{0}]" & vbCrLf & "El saldo actual es de:{1}", vCodtain, vPesoTar), _
                                                 "Saldos", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                                vRowDgv.CurrentRow.Cells("nnum_conte").Value = vPesoTar
+                                vDgv.CurrentRow.Cells("nnum_conte").Value = vPesoTar
                                 If vPesoTar <= 0 Then
-                                    vRowDgv.CurrentRow.Cells("nnum_conte").Value = 0
+                                    vDgv.CurrentRow.Cells("nnum_conte").Value = 0
                                 End If
                                 Return False
                             End If
                             ' Unit value = Dpe_ncanpro / Dpe_ncan, rounded to 5 decimals. A
                             ' Dpe_ncan of zero gives Infinity or NaN from Double division rather
                             ' than an exception.
-                            vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(CType(vRow("Dpe_ncanpro"), Double) / CType(vRow("Dpe_ncan"), Double), 5)
+                            vDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(CType(vRow("Dpe_ncanpro"), Double) / CType(vRow("Dpe_ncan"), Double), 5)
                             'cuando el valor afactar es el mismo que el invtario por medio de divido da 0.999999999999..13874287483
                             'para evitar que cambie y quede el mismo valor se hace este caso especial.
                             If vPesoTar = vCant Then
-                                vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = CType(vRow("Dpe_ncanpro"), Double) / vCant
+                                vDgv.CurrentRow.Cells("ncanuni_ent").Value = CType(vRow("Dpe_ncanpro"), Double) / vCant
                             End If
                             ' Totals are calculated here, before the transfer branch below, which
                             ' may replace nnum_conte or ncanuni_ent afterwards.
@@ -183,7 +183,7 @@ Partial Public Class xBook
                                 If vCant > vcantNogestionados Then
                                     If vcantNogestionados > 0 Then
                                         MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
-                                        vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                        vDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
                                     Else
                                         MsgBox("No hay pendientes para gestionar")
                                         Return False
@@ -191,7 +191,7 @@ Partial Public Class xBook
                                 End If
                                 ' This replaces the unit value computed above with the one from
                                 ' the origin balance row.
-                                vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
+                                vDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
                             Else
                                 MsgBox(StringLookup.GetString(-53332577))
                                 Return False
@@ -237,13 +237,13 @@ Partial Public Class xBook
                                 If vCant > vcantNogestionados Then
                                     If vcantNogestionados > 0 Then
                                         MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
-                                        vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                        vDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
                                     Else
                                         MsgBox("No hay pendientes para gestionar")
                                         Return False
                                     End If
                                 End If
-                                vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
+                                vDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
                             Else
                                 MsgBox(StringLookup.GetString(-53331410))
                                 Return False
@@ -257,9 +257,9 @@ Partial Public Class xBook
                                 ' The unit value is filled only when the cell is empty, so a value
                                 ' already set by the transfer branch above is kept. A cell holding
                                 ' Nothing throws here, and the outer handler returns False.
-                                If vRowDgv.CurrentRow.Cells("ncanuni_ent").Value.ToString.Trim = String.Empty Then
+                                If vDgv.CurrentRow.Cells("ncanuni_ent").Value.ToString.Trim = String.Empty Then
                                     vValorUnitario = CDbl(vDataTable.Rows(0)(0).ToString)
-                                    vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = vValorUnitario
+                                    vDgv.CurrentRow.Cells("ncanuni_ent").Value = vValorUnitario
                                 End If
                             Else
                                 ' With no price row, the dispatch is rejected without a message.
@@ -292,13 +292,13 @@ Partial Public Class xBook
                                 If vCant > vcantNogestionados Then
                                     If vcantNogestionados > 0 Then
                                         MsgBox(String.Format("No hay pendientes por gestionar suficientes. Disponibles: {0}", vcantNogestionados.ToString))
-                                        vRowDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
+                                        vDgv.CurrentRow.Cells("nnum_conte").Value = vcantNogestionados
                                     Else
                                         MsgBox("No hay pendientes para gestionar")
                                         Return False
                                     End If
                                 End If
-                                vRowDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
+                                vDgv.CurrentRow.Cells("ncanuni_ent").Value = Math.Round(vRow("ncanuni_ent"), 5)
                             Else
                                 MsgBox(StringLookup.GetString(-53331410))
                                 Return False

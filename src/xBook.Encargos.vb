@@ -149,11 +149,11 @@ Partial Public Class xBook
                             strAcessoriaExcecaoSQL = CStr(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(strSQL, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString))
                             dgw_Book.CurrentRow.Cells(GRIDBOOK_ITEMEXTRA_COUNTDOCUMENTOS).Value = strAcessoriaExcecaoSQL
 
-                            Dim tmp_selBook_Dataset As New CLS_BookDataset(CONSULTA_DOCUMENTOS, FILTRO_ITEM_VALOR_1 & strItemIdSql & FILTRO_ITEM_VALOR_2 & StrAcessoriaTaxaPass.Replace("'", "''") & FILTRO_ITEM_VALOR_3)
+                            Dim selDocumentos_Dataset As New CLS_BookDataset(CONSULTA_DOCUMENTOS, FILTRO_ITEM_VALOR_1 & strItemIdSql & FILTRO_ITEM_VALOR_2 & StrAcessoriaTaxaPass.Replace("'", "''") & FILTRO_ITEM_VALOR_3)
 
-                            If Not (tmp_selBook_Dataset Is Nothing) AndAlso tmp_selBook_Dataset.HeaderTable.Rows.Count > 0 Then
+                            If Not (selDocumentos_Dataset Is Nothing) AndAlso selDocumentos_Dataset.HeaderTable.Rows.Count > 0 Then
                                 ' When no document matches, the fee cell keeps its previous value.
-                                dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_TAXA_PASSAGEM).Value = tmp_selBook_Dataset.HeaderTable.Rows(0).Item(BOOK_ENCARGOS_VALOR2)
+                                dgw_Book.CurrentRow.Cells(GRIDBOOK_COLUNA_TAXA_PASSAGEM).Value = selDocumentos_Dataset.HeaderTable.Rows(0).Item(BOOK_ENCARGOS_VALOR2)
                             End If
 
                             If String.IsNullOrWhiteSpace(Sender.txt_ItemExcepcional_taxapassagem.Text) Then

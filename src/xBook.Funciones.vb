@@ -104,7 +104,7 @@ Partial Public Class xBook
     Private Shared Function UpdateRowAmount(ByVal f As Object, ByVal dgDetails As Object) As Boolean
         Dim dgv As DataGridView
         Dim DocumentoAutorizacion As CLS_Book_Document
-        Dim BookDocument2 As CLS_BookDataset
+        Dim dsAutorizacion As CLS_BookDataset
         Dim numRenglon As Integer = 0
         Dim tmpSerie As String = String.Empty
         Try
@@ -134,14 +134,14 @@ Partial Public Class xBook
                 Dim tmpUserSerie As String = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329210), StringLookup.dc(-53329644), StringLookup.dc(-53282012)), CONFIG.SystemConnectionString))
                 Dim tmpTotAuth As String = CStr(SqlHelper.ExecuteScalar(String.Format(StringLookup.dc(-53329628), tmpUserSerie.ToString, numRenglon), CONFIG.SystemConnectionString))
 
-                BookDocument2 = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpTotAuth, "'", "''") & "'")
+                dsAutorizacion = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpTotAuth, "'", "''") & "'")
 
                 Dim cantAuth As Double = 0
                 ' A missing or zero authorized quantity clears PrecioS to DBNull, so the row does
                 ' not keep an amount from an earlier authorization. The function still returns
                 ' True.
-                If Not BookDocument2.HeaderTable Is Nothing AndAlso BookDocument2.HeaderTable.Rows.Count > 0 AndAlso BookDocument2.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
-                    cantAuth = CDbl(BookDocument2.HeaderTable.Rows(0).Item("CantAuth"))
+                If Not dsAutorizacion.HeaderTable Is Nothing AndAlso dsAutorizacion.HeaderTable.Rows.Count > 0 AndAlso dsAutorizacion.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
+                    cantAuth = CDbl(dsAutorizacion.HeaderTable.Rows(0).Item("CantAuth"))
                     dgv.Rows(dgv.CurrentRow.Index).Cells("PrecioS").Value = cantAuth
                 Else
                     dgv.Rows(dgv.CurrentRow.Index).Cells("PrecioS").Value = System.DBNull.Value
@@ -175,7 +175,7 @@ Partial Public Class xBook
         Dim DocumentoAutorizacion As CLS_Book_Document
         Dim porcMax As Double
         Dim drPrice As DataRow
-        Dim BookDocument2, BookDocument3 As CLS_BookDataset
+        Dim dsAutorizacion, dsAutorizacionRenglon As CLS_BookDataset
         Dim tmpSerie As String
 
         Try
@@ -278,10 +278,10 @@ Partial Public Class xBook
                                 MsgBox(StringLookup.dc(-53323075))
                                 Return False
                             End If
-                            BookDocument2 = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpAuth, "'", "''") & "'")
+                            dsAutorizacion = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpAuth, "'", "''") & "'")
                             cantAuth = 0
-                            If Not BookDocument2.HeaderTable Is Nothing AndAlso BookDocument2.HeaderTable.Rows.Count > 0 AndAlso BookDocument2.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
-                                cantAuth = CDbl(BookDocument2.HeaderTable.Rows(0).Item("CantAuth"))
+                            If Not dsAutorizacion.HeaderTable Is Nothing AndAlso dsAutorizacion.HeaderTable.Rows.Count > 0 AndAlso dsAutorizacion.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
+                                cantAuth = CDbl(dsAutorizacion.HeaderTable.Rows(0).Item("CantAuth"))
                                 porcMax = CDbl(DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53329760)))
                                 precioS = CDbl(dgv.CurrentRow.Cells("PrecioS").Value)
                                 ' Deviation is measured against the entered price, not the
@@ -310,10 +310,10 @@ Partial Public Class xBook
                                     tmpUserSerie = CStr(SqlHelper.ExecuteScalar(tmpSql, CONFIG.SystemConnectionString))
                                     tmpSql = String.Format(StringLookup.dc(-53329628), tmpUserSerie.ToString, numRenglon)
                                     tmpTotAuth = CStr(SqlHelper.ExecuteScalar(tmpSql, CONFIG.SystemConnectionString))
-                                    BookDocument3 = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpTotAuth, "'", "''") & "'")
+                                    dsAutorizacionRenglon = New CLS_BookDataset("AUTHSERIE", "SELECT CantAuth FROM BK001 WHERE Serie='" & Replace(tmpSerie, "'", "''") & "' and Id_Autorizacion='" & Replace(tmpTotAuth, "'", "''") & "'")
                                     cantAuth2 = 0
-                                    If Not BookDocument3.HeaderTable Is Nothing AndAlso BookDocument3.HeaderTable.Rows.Count > 0 AndAlso BookDocument3.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
-                                        cantAuth2 = CDbl(BookDocument3.HeaderTable.Rows(0).Item("CantAuth"))
+                                    If Not dsAutorizacionRenglon.HeaderTable Is Nothing AndAlso dsAutorizacionRenglon.HeaderTable.Rows.Count > 0 AndAlso dsAutorizacionRenglon.HeaderTable.Rows(0).Item("CantAuth") <> 0 Then
+                                        cantAuth2 = CDbl(dsAutorizacionRenglon.HeaderTable.Rows(0).Item("CantAuth"))
                                         porcMax = CDbl(DocumentoAutorizacion.dtEnc.Rows(0).Item(StringLookup.dc(-53329760)))
                                         precioS = CDbl(dgv.CurrentRow.Cells("PrecioS").Value)
                                         porcDif = (precioS - cantAuth2) * 100 / precioS

@@ -51,34 +51,34 @@ Partial Public Class xBook
                     End Try
 
                     Dim Sql As String = "SELECT IDPreco FROM SBOCONFIG WHERE IDCONFIG = 1"
-                    Dim DT3 As DataTable
-                    Dim Row2 As DataRow
-                    DT3 = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
+                    Dim dtConfig As DataTable
+                    Dim drPrecio As DataRow
+                    dtConfig = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
                     ' With no active price table configured, the lookup is skipped and the row is
                     ' accepted unchanged.
-                    If Not (DT3 Is Nothing) AndAlso DT3.Rows.Count > 0 AndAlso DT3.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
-                        Dim IdPreco As String = DT3.Rows(0)("IDPreco").ToString.Trim
+                    If Not (dtConfig Is Nothing) AndAlso dtConfig.Rows.Count > 0 AndAlso dtConfig.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
+                        Dim IdPreco As String = dtConfig.Rows(0)("IDPreco").ToString.Trim
                         ' Description fields come from the base rows (IDPreco = 0), while Quant
                         ' and Unitario come from the active table joined on the same material.
                         ' Single quotes in the code are doubled before it goes into the SQL text.
-                        Dim DT2 As DataTable = SqlHelper.ExecuteDatatable _
+                        Dim dtPrecios As DataTable = SqlHelper.ExecuteDatatable _
                                                         (String.Format("SELECT tb1.IDPreco, tb1.IDMaterial, tb1.IDGrupo, tb1.IDSubGrupo, " & _
                                                                        "tb1.Descricao, tb1.UND, tb1.DescUnid, tb1.aliquota_ISSQN, tb2.Quant, " & _
                                                                        "tb2.Unitario FROM  CADMAT_PRECOS tb1 INNER JOIN CADMAT_PRECOS tb2 ON " & _
                                                                        "tb1.IDMaterial = tb2.IDMaterial AND tb2.IDPreco = " & IdPreco & _
                                                                        " WHERE tb1.IDPreco = 0 AND tb1.IDMaterial = '{0}'", IDM.Replace("'", "''")), _
                                                                        CONFIG.SystemConnectionString)
-                        If Not (DT2 Is Nothing) AndAlso DT2.Rows.Count > 0 Then
-                            Row2 = DT2.Rows(0)
+                        If Not (dtPrecios Is Nothing) AndAlso dtPrecios.Rows.Count > 0 Then
+                            drPrecio = dtPrecios.Rows(0)
 
-                            OGrid.CurrentRow.Cells(clsBookDocumentItens.VlrUnitarioColumnName).Value = CType(Row2("Unitario").ToString, Double)
+                            OGrid.CurrentRow.Cells(clsBookDocumentItens.VlrUnitarioColumnName).Value = CType(drPrecio("Unitario").ToString, Double)
 
                             ' Unitario is stored as given, then replaced by the per-unit price
                             ' when Quant is positive, rounded to 5 places. For example, 10 / 3
                             ' gives 3.33333.
-                            If (CType(Row2("Quant"), Double)) > 0 Then
+                            If (CType(drPrecio("Quant"), Double)) > 0 Then
                                 OGrid.CurrentRow.Cells(clsBookDocumentItens.VlrUnitarioColumnName).Value = _
-                                    Math.Round(Row2("Unitario") / Row2("Quant"), 5)
+                                    Math.Round(drPrecio("Unitario") / drPrecio("Quant"), 5)
                             End If
 
                             ' A zero unit price cannot stay on the row, so the user is asked for
@@ -89,7 +89,7 @@ Partial Public Class xBook
 
                             ' Here the available quantity is the table's Quant as it is.
                             ' ValidateItemQuantity subtracts the quantity already used.
-                            OGrid.CurrentRow.Cells(clsBookDocumentItens.infeQntDisponivelColumnName).Value = Row2("Quant")
+                            OGrid.CurrentRow.Cells(clsBookDocumentItens.infeQntDisponivelColumnName).Value = drPrecio("Quant")
                         Else
                             ' The material has no row in both the base and the active price table.
                             Return False
@@ -173,26 +173,26 @@ Partial Public Class xBook
 
 
                     Dim Sql As String = "SELECT IDPreco FROM SBOCONFIG WHERE IDCONFIG = 1"
-                    Dim DT3 As DataTable
-                    Dim DT2 As DataTable
-                    Dim Row2 As DataRow
-                    DT3 = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
-                    If Not (DT3 Is Nothing) AndAlso DT3.Rows.Count > 0 AndAlso DT3.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
-                        Dim IdPreco As String = DT3.Rows(0)("IDPreco").ToString.Trim
+                    Dim dtConfig As DataTable
+                    Dim dtPrecios As DataTable
+                    Dim drPrecio As DataRow
+                    dtConfig = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
+                    If Not (dtConfig Is Nothing) AndAlso dtConfig.Rows.Count > 0 AndAlso dtConfig.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
+                        Dim IdPreco As String = dtConfig.Rows(0)("IDPreco").ToString.Trim
 
-                        DT2 = SqlHelper.ExecuteDatatable _
+                        dtPrecios = SqlHelper.ExecuteDatatable _
                                 (String.Format(StringLookup.dc(-53330146) & IdPreco &
                                                " WHERE tb1.IDPreco = 0 AND tb1.IDMaterial = '{0}'", IDM.Replace("'", "''")),
                                                CONFIG.SystemConnectionString)
-                        If Not (DT2 Is Nothing) AndAlso DT2.Rows.Count > 0 Then
-                            Row2 = DT2.Rows(0)
+                        If Not (dtPrecios Is Nothing) AndAlso dtPrecios.Rows.Count > 0 Then
+                            drPrecio = dtPrecios.Rows(0)
 
                             ' A price row with no positive quantity rejects the item, so the
                             ' division below never uses zero.
-                            If Row2("Quant") > 0 Then
-                                OGrid.CurrentRow.Cells(StringLookup.dc(-53291879)).Value = Row2(StringLookup.dc(-53291879))
+                            If drPrecio("Quant") > 0 Then
+                                OGrid.CurrentRow.Cells(StringLookup.dc(-53291879)).Value = drPrecio(StringLookup.dc(-53291879))
                                 OGrid.CurrentRow.Cells(clsBookDocumentItens.VlrUnitarioColumnName).Value =
-                                    Math.Round(Row2("Unitario") / Row2("Quant"), 5)
+                                    Math.Round(drPrecio("Unitario") / drPrecio("Quant"), 5)
 
                                 Dim UsedQuantity As Double = CType(SqlHelper.ExecuteScalar(
                                     String.Format(StringLookup.dc(-53330042), StringLookup.dc(-53330380), StringLookup.dc(-53330359), IDM.Replace("'", "''")),
@@ -200,15 +200,15 @@ Partial Public Class xBook
 
                                 ' Available is the table quantity minus what is already used. For
                                 ' example, 100 - 40 gives 60.
-                                OGrid.CurrentRow.Cells(clsBookDocumentItens.infeQntDisponivelColumnName).Value = Row2("Quant") - UsedQuantity
+                                OGrid.CurrentRow.Cells(clsBookDocumentItens.infeQntDisponivelColumnName).Value = drPrecio("Quant") - UsedQuantity
                             Else
-                                MsgBox(String.Format(StringLookup.dc(-53330326), IDM, Row2("Quant").ToString))
+                                MsgBox(String.Format(StringLookup.dc(-53330326), IDM, drPrecio("Quant").ToString))
                                 Return False
                             End If
                         Else
                             Return False
                         End If
-                    End If ' DT3
+                    End If ' dtConfig
                 End If
             End If
 
@@ -230,9 +230,9 @@ Partial Public Class xBook
         Dim IdPreco As String = String.Empty
         Dim OGrid As DataGridView
         Dim IDM As String
-        Dim DT3 As DataTable
-        Dim DT2 As DataTable
-        Dim Row2 As DataRow
+        Dim dtConfig As DataTable
+        Dim dtPrecios As DataTable
+        Dim drPrecio As DataRow
         Dim BookKey As String
         Dim BookSubKey As String
 
@@ -292,9 +292,9 @@ Partial Public Class xBook
                         End Try
 
                         Sql = "SELECT IDPreco FROM SBOCONFIG WHERE IDCONFIG = 1"
-                        DT3 = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
-                        If DT3 IsNot Nothing AndAlso DT3.Rows.Count > 0 AndAlso DT3.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
-                            IdPreco = DT3.Rows(0)("IDPreco").ToString.Trim
+                        dtConfig = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
+                        If dtConfig IsNot Nothing AndAlso dtConfig.Rows.Count > 0 AndAlso dtConfig.Rows(0)("IDPreco").ToString.Trim <> String.Empty Then
+                            IdPreco = dtConfig.Rows(0)("IDPreco").ToString.Trim
                         End If
 
                         Sql = String.Format(StringLookup.dc(-53333300), BookSubKey.Replace("'", "''"), IDM.Replace("'", "''"), BookKey.Replace("'", "''"))
@@ -324,19 +324,19 @@ Partial Public Class xBook
                         End Try
 
                         Sql = String.Format(StringLookup.dc(-53282669) & IdPreco & " WHERE tb1.IDPreco = 0 AND tb1.IDMaterial = '{0}'", IDM.Replace("'", "''"))
-                        DT2 = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
-                        If DT2 IsNot Nothing AndAlso DT2.Rows.Count > 0 Then
-                            Row2 = DT2.Rows(0)
+                        dtPrecios = SqlHelper.ExecuteDatatable(Sql, CONFIG.SystemConnectionString)
+                        If dtPrecios IsNot Nothing AndAlso dtPrecios.Rows.Count > 0 Then
+                            drPrecio = dtPrecios.Rows(0)
                             ' With a positive quantity the unit price is Unitario / Quant.
                             ' Otherwise Unitario is used directly. Both paths round to 5 places
                             ' and then recompute the line totals.
-                            If CType(Row2("Quant"), Double) > 0 Then
+                            If CType(drPrecio("Quant"), Double) > 0 Then
                                 OGrid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value =
-                                    Math.Round(CType(Row2("Unitario"), Double) / CType(Row2("Quant"), Double), 5)
+                                    Math.Round(CType(drPrecio("Unitario"), Double) / CType(drPrecio("Quant"), Double), 5)
                                 CalculateLineTotals(Book, sender)
                             Else
                                 OGrid.CurrentRow.Cells(StringLookup.dc(-53282448)).Value =
-                                    Math.Round(CType(Row2("Unitario"), Double), 5)
+                                    Math.Round(CType(drPrecio("Unitario"), Double), 5)
                                 CalculateLineTotals(Book, sender)
                             End If
                         Else

@@ -7,10 +7,10 @@ Partial Public Class xBook
     Private Shared Function LoadBookHeader(sender As Object, e As Object) As Boolean
         Try
             If CallByName(sender, StringLookup.GetString(-53283274), CallType.Get) IsNot Nothing Then
-                Dim intSAE As String = CallByName(CallByName(sender, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216481)).ToString.Trim
-                Dim intCorrelativo As String = CallByName(CallByName(sender, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216471)).ToString.Trim
+                Dim strSAE As String = CallByName(CallByName(sender, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216481)).ToString.Trim
+                Dim strCorrelativo As String = CallByName(CallByName(sender, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216471)).ToString.Trim
 
-                If Not String.IsNullOrEmpty(intSAE) Then
+                If Not String.IsNullOrEmpty(strSAE) Then
                     Dim x_cod_libro As String = StringLookup.GetString(-53216451)
                     Dim objBook As New CoreFoundation.eBOOK.BusinessLayer.CLS_Book
                     Dim libro As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = objBook.GetBook(x_cod_libro)
@@ -36,7 +36,7 @@ Partial Public Class xBook
                         ' Header values are copied only when this code converts to 1. Any other
                         ' number leaves the strings empty and both dates at Date's default value.
                         ' A non-numeric code throws here and ends up in the Catch.
-                        If CDbl(intSAE) = 1 Then
+                        If CDbl(strSAE) = 1 Then
                             CodigoTituloPrincipal = dtLibros.Rows(0).Item(StringLookup.GetString(-53218043)).ToString.Trim
                             Contrato = dtLibros.Rows(0).Item(StringLookup.GetString(-53216471)).ToString.Trim
                             NumeroLicitacion = dtLibros.Rows(0).Item(StringLookup.GetString(-53216405)).ToString.Trim
@@ -72,7 +72,7 @@ Partial Public Class xBook
 
                         ' Single quotes are doubled so each value stays inside its quoted literal
                         ' in the query text.
-                        strQuery &= StringLookup.GetString(-53216656) & intSAE.Replace("'", "''") & StringLookup.GetString(-53216620) & intCorrelativo.Replace("'", "''") & StringLookup.GetString(-53216608)
+                        strQuery &= StringLookup.GetString(-53216656) & strSAE.Replace("'", "''") & StringLookup.GetString(-53216620) & strCorrelativo.Replace("'", "''") & StringLookup.GetString(-53216608)
 
                         Dim dtSol As DataTable = SqlHelper.ExecuteDatatable(strQuery, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
 
@@ -130,7 +130,7 @@ Partial Public Class xBook
     End Function
     Private Shared Function CalculateDiscount(sender As Object, e As Object) As Boolean
         Dim objHija As Object
-        Dim dblPorcentaje, intSalarioDiarioFinal As Double
+        Dim dblPorcentaje, dblSalarioDiarioFinal As Double
         Dim drHijaRow() As DataRow
         Try
             ' The child record comes from e, not sender, through two properties looked up with the
@@ -140,7 +140,7 @@ Partial Public Class xBook
                 ' Blank text counts as 0. IIf evaluates both branches, so the lookup runs either
                 ' way. Non-blank text that is not numeric throws on conversion to Double.
                 dblPorcentaje = IIf(CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53281853)).ToString.Trim = String.Empty, 0, CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53281853)))
-                intSalarioDiarioFinal = IIf(CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216943)).ToString.Trim = String.Empty, 0, CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216943)))
+                dblSalarioDiarioFinal = IIf(CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216943)).ToString.Trim = String.Empty, 0, CallByName(CallByName(objHija, StringLookup.GetString(-53283274), CallType.Get), StringLookup.GetString(-53282042), CallType.Get, StringLookup.GetString(-53216943)))
 
                 Dim Monto As Double = 0
 
@@ -181,7 +181,7 @@ Partial Public Class xBook
 
                         ' This branch multiplies directly, with no division by 100. For example, 2
                         ' × 150 gives 300.
-                        Monto = dblPorcentaje * intSalarioDiarioFinal
+                        Monto = dblPorcentaje * dblSalarioDiarioFinal
                     End If
 
                     ' The amount is always written once a type is set, including 0 when the table
